@@ -1,0 +1,129 @@
+using System;
+using System.Text;
+using System.Net;
+using System.IO;
+using System.IO.Compression;
+using System.Web;
+
+/*
+ * User Agent info: http://www.useragentstring.com/pages/useragentstring.php?id=118
+ * 
+ */
+
+namespace FacebookChat
+{
+    internal class FacebookHTTP
+    {
+        internal static HttpWebRequest Request(string URL)
+        {
+            // Locking on the URL string only serialises callers that pass the same string
+            // instance.
+            lock (URL)
+            {
+                HttpWebRequest request = (HttpWebRequest)HttpWebRequest.Create(URL);
+                request.UserAgent = "Mozilla/4.0 (compatible; MSIE 7.0; Windows NT 6.1; Trident/4.0; .NET CLR 2.0.50727;)";
+                request.Accept = "Accept: */*";
+                request.Headers.Add(HttpRequestHeader.AcceptEncoding, "gzip,deflate");
+                // Every request carries the current shared cookie set, read at creation time.
+                request.Headers.Add(HttpRequestHeader.Cookie, Cookies.ToString());
+                // Redirects are left to the caller so cookies on each hop can be captured.
+                request.AllowAutoRedirect = false;
+                request.KeepAlive = false;
+                request.Referer = "http://www.facebook.com/presence/popout.php";
+                request.ServicePoint.Expect100Continue = false;
+                return request;
+            }
+        }
+
+        public static string ExtractDtsg(string html)
+        {
+
+            try
+            {
+                int pos = html.IndexOf(",fb_dtsg:\"");
+                if (pos != -1)
+                {
+                    pos += ",fb_dtsg:\"".Length;
+                    // If no closing quote follows, length goes negative and Substring throws,
+                    // which yields an empty string.
+                    int length = html.IndexOf("\",", pos) - pos;
+                    return html.Substring(pos, length);
+                }
+            }
+            catch { }
+
+            return string.Empty;
+        }
+        
+        internal static StreamReader ResponseStream(HttpWebResponse response)
+        {
+            lock (response)
+            {
+                Stream st = response.GetResponseStream();
+                // The decompressing stream is chosen from Content-Encoding because the request
+                // advertises gzip and deflate.
+                if (response.ContentEncoding.ToLower().Contains("gzip")) st = new GZipStream(st, CompressionMode.Decompress);
+                else if (response.ContentEncoding.ToLower().Contains("deflate")) st = new DeflateStream(st, CompressionMode.Decompress);
+                // Cookies are read here so every response read through this helper updates the
+                // shared cookie set.
+                FacebookChat.Cookies.ParseCookies(response);
+                return new StreamReader(st);
+            }
+        }
+
+        internal static bool SetRequestPost(ref HttpWebRequest Request, string PostData)
+        {
+            lock (Request)
+            {
+                try
+                {
+                    // With buffering off, ContentLength must be set before GetRequestStream, which
+                    // is why it comes first.
+                    Request.AllowWriteStreamBuffering = false;
+                    Request.AllowAutoRedirect = false;
+                    Request.Method = "POST";
+                    Request.ContentType = "application/x-www-form-urlencoded";
+                    ASCIIEncoding encoding = new ASCIIEncoding();
+                    // ASCII encoding turns non-ASCII characters into '?', so PostData should
+                    // already be URL-encoded.
+                    byte[] data = encoding.GetBytes(PostData);
+                    Request.ContentLength = data.Length;
+                    Stream wstream = Request.GetRequestStream();
+                    wstream.Write(data, 0, data.Length);
+                    wstream.Close();
+
+                    return true;
+                }
+                catch{ return false; }
+            }
+        }
+
+        internal static string ExtractFormInputValue(ref string html, string name, bool urlEncode)
+        {
+            lock (html)
+            {
+                try
+                {
+                    int pos = html.IndexOf("name=\"" + name + "\"");
+                    if (pos < 0) return null;
+                    // Steps back to the start of the tag so the value attribute is found even if
+                    // it precedes name.
+                    pos = html.LastIndexOf("<", pos);
+                    pos = html.IndexOf("value=\"", pos);
+                    if (pos < 0) return null;
+                    // Skips the seven characters of value=".
+                    pos += 7;
+                    int endpos = html.IndexOf("\"", pos);
+                    if (endpos < 0) return null;
+                    string data = html.Substring(pos, endpos - pos);
+                    // Returns null when the field or its value is not found; with urlEncode the
+                    // raw value is URL-encoded.
+                    if(data != null)
+                        if(urlEncode) data = HttpUtility.UrlEncode(data);
+                    return data;
+                }
+                catch { return null; }
+            }
+        }
+    }
+}

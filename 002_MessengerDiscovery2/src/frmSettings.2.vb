@@ -1,0 +1,4 @@
+Partial Public Class frmSettings
+    Inherits System.Windows.Forms.Form
+
+End Class
