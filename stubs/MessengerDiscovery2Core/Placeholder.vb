@@ -1,0 +1,2 @@
+Namespace MessengerDiscovery2Core
+End Namespace
