@@ -1,2 +1,0 @@
-Namespace MessengerDiscovery2Core
-End Namespace
