@@ -35,7 +35,7 @@ Public Class Message
     Public Sub Cancel()
         CancelMessage = True
     End Sub
-    Public Property c() As String
+    Public Property DecodedMessage() As String
         Get
             Return _sMessage
         End Get

@@ -150,8 +150,8 @@ Public Class MessengerEvents
                 ' Capitalizing runs before trimming, so a message with leading spaces keeps its
                 ' first letter as typed: "  hi" becomes "hi". The length check keeps Substring
                 ' from failing on an empty message.
-                If CurrentUser.Settings.CapitalizeFirstLetter AndAlso Message.Text.Length > 0 Then Message.Text = Message.Text.Substring(0, 1).ToUpper & Message.Text.Substring(1)
-                If CurrentUser.Settings.MessageTrim AndAlso Message.Text.Length > 0 Then Message.Text = Message.Text.Trim
+                If CurrentUser.Settings.CapitalizeFirstLetter AndAlso Message.DecodedMessage.Length > 0 Then Message.DecodedMessage = Message.DecodedMessage.Substring(0, 1).ToUpper & Message.DecodedMessage.Substring(1)
+                If CurrentUser.Settings.MessageTrim AndAlso Message.DecodedMessage.Length > 0 Then Message.DecodedMessage = Message.DecodedMessage.Trim
                 ' The font of the last plain-text message sent is stored as the user's font
                 ' setting.
                 CurrentUser.Settings.FontName = Message.Font
@@ -169,10 +169,10 @@ Public Class MessengerEvents
                     ' " tag gets contenttype="P" inserted, unless a "P" is already present. With
                     ' "m", every occurrence becomes "mp". Replace changes every match, not just
                     ' the first.
-                    If Not Message.Text.Contains("contenttype=""m""") Then
-                        If Not Message.Text.Contains("contenttype=""P""") Then Message.Text = Message.Text.Replace("<msnobj ", "<msnobj contenttype=""P"" ")
+                    If Not Message.DecodedMessage.Contains("contenttype=""m""") Then
+                        If Not Message.DecodedMessage.Contains("contenttype=""P""") Then Message.DecodedMessage = Message.DecodedMessage.Replace("<msnobj ", "<msnobj contenttype=""P"" ")
                     Else
-                        Message.Text = Message.Text.Replace("contenttype=""m""", "contenttype=""mp""")
+                        Message.DecodedMessage = Message.DecodedMessage.Replace("contenttype=""m""", "contenttype=""mp""")
                     End If
                 End If
 

@@ -2,7 +2,7 @@ Imports System.Xml.Serialization
 Public Class UserSettings
     Friend Shared Sub Load(ByVal email As String)
         ' The user id must be set first, because CreateSavePath builds the folder from it.
-        _userID = email.getUserId().ToString()
+        _userID = Helpers.getUserId(email).ToString()
         ' Start from defaults so a missing or unreadable file cannot leave the previous user's
         ' settings in place.
         _values = New CurrentUserSettings
