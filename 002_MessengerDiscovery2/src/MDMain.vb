@@ -1,0 +1,125 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+Imports System.Configuration
+
+''' <summary>
+''' The hidden main form: it owns the tray icon and its menus, and relays every messenger client
+''' connection made to the discovery port to the server, through a WLMConnection.
+''' </summary>
+Public Class MDMain
+    Public Shared Instance As MDMain
+    ''' <summary>The Data folder shipped beside the program.</summary>
+    Public Shared ReadOnly DataPath As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(MDMain).Assembly.Location), "Data")
+
+    Public Alerts As Alerts
+    Public PinnedContacts As PinnedContacts
+    Public FBWindow As FacebookWindow
+    Public FBChat As FacebookChat.FacebookChat
+    Public FBContacts As FacebookChat.FacebookContacts
+    Public CurrentSettingsWindow As frmSettings
+    Public CurrentContactsWindow As frmContacts
+    Public MainConnection As WLMConnection
+    Public Online As Boolean
+    Public MSNPVer As Integer
+    Public AllowEvents As Boolean
+    Public USROKStart As Boolean
+    ''' <summary>Where the next accepted connection goes; DataParser moves it on XFR and RNG.</summary>
+    Public CacheIP As String = ConfigurationManager.AppSettings("ServerHost")
+    Public CachePort As Integer = CInt(ConfigurationManager.AppSettings("ServerPort"))
+    ''' <summary>Minutes left of appearing offline after sign-in; 0 is none.</summary>
+    Public SignInOfflineInterval As Integer
+
+    Private Listener As TcpListener
+
+    Public Sub New()
+        InitializeComponent()
+        Instance = Me
+    End Sub
+
+    Private Sub MDMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        TrayMenu.Icon = My.Resources.TrayIcon_Offline
+        TrayMenu.Visible = MessengerDiscovery2Core.Settings.values.MDTrayMenu
+        Alerts = New Alerts
+        PinnedContacts = New PinnedContacts
+        Dim EventLogWindow As New frmEventLog
+        Language.Refreshlanguage()
+        WLMAPI.HookEvents()
+        PluginHandler.LoadPlugins()
+        Listener = New TcpListener(IPAddress.Loopback, MessengerDiscovery2Core.SharedValues.DiscoveryPort)
+        Listener.Start()
+        Dim AcceptThread As New Thread(AddressOf AcceptClients)
+        AcceptThread.IsBackground = True
+        AcceptThread.Start()
+    End Sub
+
+    Private Sub MDMain_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
+        Hide()
+    End Sub
+
+    ''' <summary>Each client gets its own connection to where CacheIP and CachePort point now.</summary>
+    Private Sub AcceptClients()
+        Do
+            Try
+                Dim Client As TcpClient = Listener.AcceptTcpClient()
+                Dim Server As New TcpClient(CacheIP, CachePort)
+                Dim Connection As New WLMConnection(Client, Server)
+                Connection.StartTransferTheads()
+            Catch ex As Exception
+                Console.WriteLine("Relay: " & ex.Message)
+            End Try
+        Loop
+    End Sub
+
+    Public Sub ShowSettings(ByVal intCategory As Integer, ByVal intSubCategory As Integer)
+        If CurrentSettingsWindow Is Nothing OrElse CurrentSettingsWindow.IsDisposed Then CurrentSettingsWindow = New frmSettings
+        CurrentSettingsWindow.ShowSettings(intCategory, intSubCategory)
+        CurrentSettingsWindow.Show()
+        CurrentSettingsWindow.BringToFront()
+    End Sub
+
+    ''' <summary>Marks this window as holding a Facebook session, so another instance does not sign in twice.</summary>
+    Public Sub SetCurrentFacebook(ByVal strEmail As String, ByVal blSignedIn As Boolean)
+        SetProp(Handle.ToInt32, "MDFacebook:" & strEmail.ToLower, If(blSignedIn, 1, 0))
+    End Sub
+
+    Public Function GetCurrentFacebook(ByVal hwnd As IntPtr, ByVal strEmail As String) As Boolean
+        Return GetProp(hwnd.ToInt32, "MDFacebook:" & strEmail.ToLower) <> 0
+    End Function
+
+    Public Sub CloseMDToday()
+    End Sub
+
+    Private Sub Menu_EventLog_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Menu_EventLog.Click
+        frmEventLog.Instance.Show()
+        frmEventLog.Instance.BringToFront()
+    End Sub
+
+    Private Sub ContactsToolStripMenuItem1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContactsToolStripMenuItem1.Click
+        If CurrentContactsWindow Is Nothing OrElse CurrentContactsWindow.IsDisposed Then CurrentContactsWindow = New frmContacts
+        CurrentContactsWindow.Show()
+        CurrentContactsWindow.BringToFront()
+    End Sub
+
+    Private Sub GeneralSettingsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles GeneralSettingsToolStripMenuItem.Click
+        ShowSettings(SettingsForms.General_settings, 0)
+    End Sub
+
+    Private Sub AccountSettingsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AccountSettingsToolStripMenuItem.Click
+        ShowSettings(SettingsForms.Facebook_settings, 1)
+    End Sub
+
+    Private Sub ToolStripMenuItem1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripMenuItem1.Click
+        Dim Recorder As New WebcamRecorder(MessengerDiscovery2Core.MessengerWindows.ContactListWindowHandle.ToInt64, CurrentUser.Email)
+        Recorder.Show()
+    End Sub
+
+    Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AboutToolStripMenuItem.Click
+        Dim About As New frmEasterEgg
+        About.Show()
+    End Sub
+
+    Private Sub MDMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        TrayMenu.Visible = False
+    End Sub
+End Class
