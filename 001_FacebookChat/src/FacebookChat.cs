@@ -346,7 +346,7 @@ namespace FacebookChat
             catch
             { }
         }
-        internal void RaiseMessageReceived(FacebookChat.Messages.ReceivedMessage message)
+        internal void RaiseMessageReceived(ReceivedMessage message)
         {
             try
             {
@@ -366,7 +366,7 @@ namespace FacebookChat
             catch
             { }
         }
-        internal void RaiseMessageFailed(FacebookChat.Messages.SendMessage message, EMessageFailedReason reason)
+        internal void RaiseMessageFailed(SendMessage message, EMessageFailedReason reason)
         {
             try
             {
@@ -376,7 +376,7 @@ namespace FacebookChat
             catch
             { }
         }
-        internal void RaiseMessageSent(FacebookChat.Messages.SentMessage message)
+        internal void RaiseMessageSent(SentMessage message)
         {
             try
             {
@@ -482,8 +482,8 @@ namespace FacebookChat
                     { // try again
                         if (GetPostFormID() != PostFormIDREsult.Succeeded)
                         {
-                            UpdateLogInProgress(ELogInProgress.LogInFailed);
                             ErrorMessage = "Get post form ID failed.";
+                            UpdateLogInProgress(ELogInProgress.LogInFailed);
                             return;
                         }
                     }
@@ -498,8 +498,8 @@ namespace FacebookChat
             {
                 if (!GetProfile())
                 {
-                    UpdateLogInProgress(ELogInProgress.LogInFailed);
                     ErrorMessage = "Get profile failed.";
+                    UpdateLogInProgress(ELogInProgress.LogInFailed);
                     return;
                 }
             }
@@ -507,8 +507,8 @@ namespace FacebookChat
             {
                 if (!SetStatus())
                 {
-                    UpdateLogInProgress(ELogInProgress.LogInFailed);
                     ErrorMessage = "Set status failed.";
+                    UpdateLogInProgress(ELogInProgress.LogInFailed);
                     return;
                 }
             }
@@ -517,8 +517,8 @@ namespace FacebookChat
             {
                 if (!Contacts.LoadContactsFromServer())
                 {
-                    UpdateLogInProgress(ELogInProgress.LogInFailed);
                     ErrorMessage = "Get contacts failed.";
+                    UpdateLogInProgress(ELogInProgress.LogInFailed);
                     return;
                 }
             }
@@ -636,7 +636,7 @@ namespace FacebookChat
                 // When the login redirects to machine setup, the page is fetched and then a
                 // machine name is posted to it. Neither response body is read, and the login
                 // outcome is still decided from the first POST's body and cookies.
-                if (!string.IsNullOrEmpty(Location) && res.Headers["Location"].StartsWith(@"https://login.facebook.com/loginnotify/setup_machine.php"))
+                if (!string.IsNullOrEmpty(Location) && res.Headers["Location"].StartsWith(FacebookHTTP.Url(@"https://login.facebook.com/loginnotify/setup_machine.php")))
                 {
                     req = FacebookHTTP.Request(Location);
                     req.Timeout = 15000;
@@ -814,6 +814,16 @@ namespace FacebookChat
                 {
                     ErrorMessageExtended = "FullName was unabled to be extracted";
                     return false;
+                }
+                // The status message is optional: <div class="status">text <small>when</small></div>.
+                search = "<div class=\"status\">";
+                start = resStr.IndexOf(search);
+                end = resStr.IndexOf("</small>", start + 1);
+                if (start > 0 && end > 0)
+                {
+                    string[] status = resStr.Substring(start + search.Length, end - start - search.Length).Split(new[] { "<small>" }, StringSplitOptions.None);
+                    User.StatusUpdate = HttpUtility.HtmlDecode(status[0].Trim());
+                    User.StatusUpdateOn = status.Length > 1 ? status[1] : null;
                 }
                 ErrorMessage = null;
                 ErrorMessageExtended = null;

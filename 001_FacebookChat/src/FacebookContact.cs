@@ -60,7 +60,7 @@ namespace FacebookChat
             }
         }
 
-        static string GetImage(string url, string imageType)
+        internal static string GetImage(string url, string imageType)
         {
             // Short or empty thumbnail URLs produce an empty string rather than a link.
             if (string.IsNullOrEmpty(url) || url.Length < 4)

@@ -4,6 +4,8 @@ using System.Net;
 using System.IO;
 using System.IO.Compression;
 using System.Web;
+using System.Configuration;
+using System.Text.RegularExpressions;
 
 /*
  * User Agent info: http://www.useragentstring.com/pages/useragentstring.php?id=118
@@ -14,8 +16,20 @@ namespace FacebookChat
 {
     internal class FacebookHTTP
     {
+        /// <summary>
+        /// With the FacebookBaseUrl setting (e.g. http://127.0.0.1:8090), https://*.facebook.com
+        /// addresses go to that base instead, keeping their path and query.
+        /// </summary>
+        internal static string Url(string URL)
+        {
+            string baseUrl = ConfigurationManager.AppSettings["FacebookBaseUrl"];
+            if (string.IsNullOrEmpty(baseUrl)) return URL;
+            return Regex.Replace(URL, @"^https?://[^/]*facebook\.com", baseUrl.TrimEnd('/'));
+        }
+
         internal static HttpWebRequest Request(string URL)
         {
+            URL = Url(URL);
             // Locking on the URL string only serialises callers that pass the same string
             // instance.
             lock (URL)
@@ -25,7 +39,7 @@ namespace FacebookChat
                 request.Accept = "Accept: */*";
                 request.Headers.Add(HttpRequestHeader.AcceptEncoding, "gzip,deflate");
                 // Every request carries the current shared cookie set, read at creation time.
-                request.Headers.Add(HttpRequestHeader.Cookie, Cookies.ToString());
+                request.Headers.Add(HttpRequestHeader.Cookie, FacebookChat.Cookies.ToString());
                 // Redirects are left to the caller so cookies on each hop can be captured.
                 request.AllowAutoRedirect = false;
                 request.KeepAlive = false;
@@ -96,6 +110,19 @@ namespace FacebookChat
                 }
                 catch{ return false; }
             }
+        }
+
+        /// <summary>
+        /// GETs the URL, or POSTs the data when there is some, and returns the answer's text.
+        /// </summary>
+        internal static string Fetch(string URL, string PostData)
+        {
+            HttpWebRequest req = Request(URL);
+            req.Timeout = 60000;
+            if (PostData != null && !SetRequestPost(ref req, PostData))
+                throw new WebException("SetRequestPost failed.");
+            using (StreamReader sr = ResponseStream((HttpWebResponse)req.GetResponse()))
+                return sr.ReadToEnd();
         }
 
         internal static string ExtractFormInputValue(ref string html, string name, bool urlEncode)

@@ -1,0 +1,8 @@
+namespace FacebookChat
+{
+    public enum EMessageFailedReason
+    {
+        Unknown,
+        ContactOffline
+    }
+}

@@ -1,0 +1,8 @@
+namespace FacebookChat
+{
+    public class ErrorMessages
+    {
+        public string ErrorMessage;
+        public string ErrorMessageExtended;
+    }
+}

@@ -1,0 +1,9 @@
+namespace FacebookChat
+{
+    internal enum MessageReturn
+    {
+        CheckFailed,
+        FindNewChannel,
+        KeepChecking
+    }
+}
