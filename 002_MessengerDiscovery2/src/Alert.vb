@@ -18,6 +18,12 @@ Partial Public Class Alert
     Dim bCloseOnMouseOut As Boolean
     Public iRegion As Integer
 
+    Public Sub New(ByVal main As MDMain)
+        mMain = main
+        InitializeComponent()
+        ResourceManager = New FBResourceManager
+    End Sub
+
     ''' <summary>
     ''' Pinned alerts store their position and skin on Contact and leave the pinned list. Only
     ''' unpinned alerts raise AlertClose.

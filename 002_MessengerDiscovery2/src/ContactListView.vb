@@ -279,7 +279,7 @@ Public Class ContactListView
         End If
         Dim lvi As New ListViewItem
         ' Falls back to the email when the display name is empty.
-        If CurrentUser.Settings.ShowContactBy = Settings.ShowContactByTypes.DisplayName Then
+        If CurrentUser.Settings.ShowContactBy = MessengerDiscovery2Core.Settings.ShowContactByTypes.DisplayName Then
             If String.IsNullOrEmpty(Contact.DisplayFriendlyName) Then
                 lvi.Text = Contact.Email
             Else

@@ -18,7 +18,7 @@ Public Class FBResourceManager
     ''' <summary>The cache file for a URL, named by the URL's hash; Nothing for an empty URL.</summary>
     Public Function PathFromURL(ByVal strUrl As String) As String
         If String.IsNullOrEmpty(strUrl) Then Return Nothing
-        Using sha As New Security.Cryptography.SHA1Managed
+        Using sha As New System.Security.Cryptography.SHA1Managed
             Dim hash As String = BitConverter.ToString(sha.ComputeHash(Text.Encoding.UTF8.GetBytes(strUrl))).Replace("-", "")
             Return IO.Path.Combine(CachePath, hash & IO.Path.GetExtension(New Uri(strUrl).AbsolutePath))
         End Using

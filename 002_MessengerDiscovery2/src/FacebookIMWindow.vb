@@ -308,13 +308,13 @@ Public Class FacebookIMWindow
         ' gets the offline frame.
         Select Case Contact.Status
             Case FacebookStatus.Away
-                g.DrawImage(My.Resources.AwayDPFrame, Contact_DPX, Contact_DPY, 126, 125)
+                g.DrawImage(Resources.AwayDPFrame, Contact_DPX, Contact_DPY, 126, 125)
             Case FacebookStatus.Offline
-                g.DrawImage(My.Resources.OfflineDPFrame, Contact_DPX, Contact_DPY, 126, 125)
+                g.DrawImage(Resources.OfflineDPFrame, Contact_DPX, Contact_DPY, 126, 125)
             Case FacebookStatus.Online
-                g.DrawImage(My.Resources.AwailableDPFrame, Contact_DPX, Contact_DPY, 126, 125)
+                g.DrawImage(Resources.AwailableDPFrame, Contact_DPX, Contact_DPY, 126, 125)
             Case Else
-                g.DrawImage(My.Resources.OfflineDPFrame, Contact_DPX, Contact_DPY, 126, 125)
+                g.DrawImage(Resources.OfflineDPFrame, Contact_DPX, Contact_DPY, 126, 125)
         End Select
 
         If UserImage IsNot Nothing Then
@@ -330,7 +330,7 @@ Public Class FacebookIMWindow
             g.DrawImage(UserImage, drawImageDest, drawImageSource, GraphicsUnit.Pixel)
         End If
 
-        g.DrawImage(My.Resources.AwailableDPFrame, User_DPX, Me.ClientRectangle.Height - 130, 126, 126)
+        g.DrawImage(Resources.AwailableDPFrame, User_DPX, Me.ClientRectangle.Height - 130, 126, 126)
 
         If TypingAnimation IsNot Nothing Then
             If TypingAnimation.Visible Then

@@ -59,7 +59,7 @@ Public Class Helpers
     End Function
 
     Public Shared Function ResFile(strName As String, strFile As String) As String
-        Return DataPath & "\" & strName & "\" & strFile
+        Return MDMain.DataPath & "/" & strName & "/" & strFile
     End Function
 
     ''' <summary>
@@ -185,6 +185,17 @@ Public Class Helpers
         ' bounds. SWP_NOACTIVATE keeps that second step from activating it.
         ShowWindow(frm.Handle, SW_SHOWNOACTIVATE)
         SetWindowPos(CType(frm.Handle.ToInt32(), IntPtr), (HWND_TOPMOST), frm.Left, frm.Top, frm.Width, frm.Height, SWP_NOACTIVATE)
+    End Sub
+
+    ''' <summary>
+    ''' Scales the rectangle down, keeping its proportions and its top-left corner, so that neither
+    ''' side is longer than max. A rectangle that fits already is left as it is.
+    ''' </summary>
+    Public Shared Sub ResizeRect(ByRef r As Rectangle, ByVal max As Long)
+        Dim longest As Integer = Math.Max(r.Width, r.Height)
+        If longest <= max Then Exit Sub
+        r.Width = CInt(r.Width * max / longest)
+        r.Height = CInt(r.Height * max / longest)
     End Sub
 
     Public Shared Sub OpenURL(URL As String)

@@ -20,7 +20,7 @@ Public Class MDMain
     Public CurrentSettingsWindow As frmSettings
     Public CurrentContactsWindow As frmContacts
     Public MainConnection As WLMConnection
-    Public Online As Boolean
+    Public Property Online As Boolean
     Public MSNPVer As Integer
     Public AllowEvents As Boolean
     Public USROKStart As Boolean
@@ -31,6 +31,7 @@ Public Class MDMain
     Public SignInOfflineInterval As Integer
 
     Private Listener As TcpListener
+    Private WithEvents tmrSignInOffline As New System.Windows.Forms.Timer With {.Interval = 60000, .Enabled = True}
 
     Public Sub New()
         InitializeComponent()
@@ -71,7 +72,15 @@ Public Class MDMain
         Loop
     End Sub
 
-    Public Sub ShowSettings(ByVal intCategory As Integer, ByVal intSubCategory As Integer)
+    ''' <summary>Counts down the minutes of appearing offline after sign-in, then comes online.</summary>
+    Private Sub tmrSignInOffline_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrSignInOffline.Tick
+        If SignInOfflineInterval <= 0 Then Exit Sub
+        SignInOfflineInterval -= 1
+        If SignInOfflineInterval = 0 Then WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_Online)
+    End Sub
+
+    Public Sub ShowSettings(
+ByVal intCategory As Integer, ByVal intSubCategory As Integer)
         If CurrentSettingsWindow Is Nothing OrElse CurrentSettingsWindow.IsDisposed Then CurrentSettingsWindow = New frmSettings
         CurrentSettingsWindow.ShowSettings(intCategory, intSubCategory)
         CurrentSettingsWindow.Show()

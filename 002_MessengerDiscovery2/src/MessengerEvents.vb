@@ -190,6 +190,37 @@ Public Class MessengerEvents
         RaiseEvent MessageSent(Connection, Message)
     End Sub
 
+    ''' <summary>
+    ''' The received-message options, then the public event. Flooding is a message from the same
+    ''' contact less than half a second after the previous one.
+    ''' </summary>
+    Friend Shared Sub Event_MessageReceived(ByVal Connection As WLMConnection, ByVal Message As Message)
+        If Message.Type = Message.ContentType.Text_Plain Then
+            Dim From As Contact = ContactHandler.Find(Message.FromEmail, True)
+            If CurrentUser.Settings.MessageFlood Then
+                SyncLock LastReceived
+                    Dim Last As Date
+                    If LastReceived.TryGetValue(From.Email, Last) AndAlso Now.Subtract(Last).TotalMilliseconds < 500 Then Message.Cancel()
+                    LastReceived(From.Email) = Now
+                End SyncLock
+            End If
+            If CurrentUser.Settings.RemoveReceiveFormat Then
+                Message.FontEffect = ""
+                Message.FontColor = "0"
+            End If
+            If CurrentUser.Settings.RAContactMessages Then Message.FontRightAlign = True
+            If CurrentUser.Settings.FlashScroll Then
+                Helpers.SetScrollLock()
+                Helpers.SetScrollLock()
+            End If
+            From.ReceivedMessageCount += 1
+        End If
+
+        RaiseEvent MessageReceived(Connection, Message)
+    End Sub
+
+    Private Shared ReadOnly LastReceived As New Dictionary(Of String, Date)
+
     Public Shared Event MessageReceived(ByVal Connection As WLMConnection, ByVal Message As Message)
 
     Public Shared Event MessageSent(ByVal Connection As WLMConnection, ByVal Message As Message)
@@ -290,6 +321,46 @@ Public Class MessengerEvents
 
     Public Shared Event ContactInitialize(ByVal Connection As WLMConnection, ByVal Contact As Contact)
 
+
+    ''' <summary>
+    ''' Undoes what RaiseSignOut does: the user's settings load, the tray shows the user, the event
+    ''' log and pinned contacts come back, and SignIn is raised for the Facebook bar.
+    ''' </summary>
+    Friend Shared Sub RaiseSignIn()
+        Try
+            If MDMain.Instance.InvokeRequired Then
+                MDMain.Instance.Invoke(New DS_Event_SignIn(AddressOf RaiseSignIn))
+                Exit Sub
+            End If
+            If MDMain.Instance.Online Then Exit Sub
+            UserSettings.Load(CurrentUser.Email)
+            MDMain.Instance.Online = True
+            MessengerDiscovery2Core.Settings.values.LastNN6 = CurrentUser.Settings.LastNN6
+            MessengerDiscovery2Core.Settings.values.LastNN5 = CurrentUser.Settings.LastNN5
+            MessengerDiscovery2Core.Settings.values.LastNN4 = CurrentUser.Settings.LastNN4
+            MessengerDiscovery2Core.Settings.values.LastNN3 = CurrentUser.Settings.LastNN3
+            MessengerDiscovery2Core.Settings.values.LastNN2 = CurrentUser.Settings.LastNN2
+            MessengerDiscovery2Core.Settings.values.LastNN = CurrentUser.Settings.LastNN
+
+            CurrentUser.AsContact.LogEvent(Language.EventLog("SignedIn", "Signed in"), frmEventLog.MD_EVENTLOG_ICON.MD_ONLINE_ICON)
+            MDMain.Instance.TrayMenu.Text = "MessengerDiscovery 2 - " & CurrentUser.Email
+            MDMain.Instance.TrayMenu.Icon = My.Resources.TrayIcon_Online
+            frmEventLog.Instance.TopMost = CurrentUser.Settings.EventLogOnTop
+            If CurrentUser.Settings.EventLogOnTop Then frmEventLog.Instance.Show()
+            MDMain.Instance.PinnedContacts.Load()
+
+            ' Appearing offline for the chosen time: 1, 5, 10, 15 or 30 minutes.
+            Dim Minutes() As Integer = {0, 1, 5, 10, 15, 30}
+            If CurrentUser.Settings.SignInOffline > 0 AndAlso CurrentUser.Settings.SignInOffline <= UBound(Minutes) Then
+                MDMain.Instance.SignInOfflineInterval = Minutes(CurrentUser.Settings.SignInOffline)
+                WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_InvisibleAppearingOffline)
+            End If
+
+            RaiseEvent SignIn()
+        Catch ex As Exception
+            MsgBox("RaiseSignIn error: " & ex.Message, MsgBoxStyle.Critical)
+        End Try
+    End Sub
 
     Friend Shared Sub RaiseSignOut()
         Try

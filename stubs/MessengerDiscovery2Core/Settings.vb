@@ -7,6 +7,11 @@ Namespace MessengerDiscovery2Core
     Public Class Settings
         Public Shared values As GeneralSettings = Load()
 
+        Public Enum ShowContactByTypes
+            Email = 0
+            DisplayName = 1
+        End Enum
+
         Public Shared ReadOnly Property FilePath() As String
             Get
                 Return Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MessengerDiscovery 2"), "GeneralSettings.xml")
