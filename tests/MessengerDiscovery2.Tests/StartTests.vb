@@ -1,0 +1,52 @@
+Imports System.IO
+Imports System.Net.Sockets
+
+Public Class StartTests
+    <Fact>
+    Public Sub RelaysALineBothWaysAndParsesTheVersion()
+        Dim client As TcpClient = Nothing, server As TcpClient = Nothing
+        Relay(client, server)
+        Send(client, "VER 1 MSNP15 CVR0" & vbCrLf)
+        Assert.Equal("VER 1 MSNP15 CVR0", ReadLine(server))
+        Send(server, "VER 1 MSNP15 CVR0" & vbCrLf)
+        Assert.Equal("VER 1 MSNP15 CVR0", ReadLine(client))
+        Assert.Equal(15, MDMain.Instance.MSNPVer)
+        Assert.True(MDMain.Instance.AllowEvents)
+    End Sub
+
+    <Fact>
+    Public Sub StreamReaderSplitsLineAndPayloadWithoutLosingBytes()
+        Dim reader As New MDStreamReader(New MemoryStream(Encoding.UTF8.GetBytes("MSG a b 5" & vbCrLf & "helloUSR 2" & vbLf & "xy")))
+        Assert.Equal("MSG a b 5", reader.ReadLine())
+        Dim payload(4) As Byte
+        Assert.True(reader.ReadAbsolute(payload))
+        Assert.Equal("hello", Encoding.UTF8.GetString(payload))
+        Assert.Equal("USR 2", reader.ReadLine())
+        Dim tooLong(2) As Byte
+        Assert.False(reader.ReadAbsolute(tooLong))
+        Assert.Null(reader.ReadLine())
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceParamsPutsTheNewValueAtItsIndex()
+        Assert.Equal("XFR 1 SB 127.0.0.1:1864 CKI", Helpers.ReplaceParams(Split("XFR 1 SB 10.0.0.1:1863 CKI", " "), "127.0.0.1:1864", 3))
+        Assert.Equal("MSG x ", Helpers.ReplaceParams(Split("MSG a", " "), "x", 1))
+        Assert.Equal("MSG a", Helpers.ReplaceParams(Split("MSG a", " "), "x", 5))
+    End Sub
+
+    <Fact>
+    Public Sub MessageIsParsedAndRebuiltWithItsNewLength()
+        Dim body As String = "MIME-Version: 1.0" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "X-MMS-IM-Format: FN=Segoe%20UI; EF=B; CO=0; PF=22" & vbCrLf & vbCrLf & "hi"
+        Dim m As New Message("MSG bob@example.com Bob " & body.Length, Encoding.UTF8.GetBytes(body))
+        Assert.Equal(Message.ContentType.Text_Plain, m.Type)
+        Assert.Equal("bob@example.com", m.FromEmail)
+        Assert.Equal("hi", m.DecodedMessage)
+        Assert.Equal("Segoe UI", m.Font)
+        m.DecodedMessage = "hello é"
+        m.FontEffect = "U"
+        Dim rebuilt As String = Encoding.UTF8.GetString(m.Bytes())
+        Assert.EndsWith(vbCrLf & vbCrLf & "hello é", rebuilt)
+        Assert.Contains("EF=U;", rebuilt)
+        Assert.Equal("MSG bob@example.com Bob " & Encoding.UTF8.GetByteCount(rebuilt), m.PayloadHeader())
+    End Sub
+End Class
