@@ -6,10 +6,6 @@ Imports MessengerDiscovery2.RegistrySettings
 Partial Public Class frmSettings
     Inherits System.Windows.Forms.Form
 
-#Region "Windows APIs"
-    Private Declare Auto Function SetWindowText Lib "user32" (ByVal hWnd As IntPtr, ByVal lpstring As String) As Boolean
-#End Region
-
 
     Public Sub SaveSettings()
         Try
@@ -21,7 +17,7 @@ Partial Public Class frmSettings
 
             Dim generalSettings As MessengerDiscovery2Core.GeneralSettings
             With CurrentUser.Settings
-                generalSettings = Settings.values
+                generalSettings = MessengerDiscovery2Core.Settings.values
                 If LanguageSelection.SelectedItem <> Nothing Then
                     generalSettings.Language = LanguageSelection.SelectedItem.ToString
                 End If
@@ -204,7 +200,7 @@ Partial Public Class frmSettings
 
             ' The values are persisted only after every field has been copied. Any exception
             ' thrown earlier skips both saves.
-            Settings.SaveSettings()
+            MessengerDiscovery2Core.Settings.SaveSettings()
 
             UserSettings.Save()
 
@@ -247,7 +243,7 @@ Partial Public Class frmSettings
             LoadingSettings = True
 
             Dim cus As CurrentUserSettings = CurrentUser.Settings
-            Dim generalSettings As MessengerDiscovery2Core.GeneralSettings = Settings.values
+            Dim generalSettings As MessengerDiscovery2Core.GeneralSettings = MessengerDiscovery2Core.Settings.values
             If cus Is Nothing Or generalSettings Is Nothing Then
                 Exit Sub
             End If

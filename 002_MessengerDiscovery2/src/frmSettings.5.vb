@@ -74,7 +74,7 @@ Partial Public Class frmSettings
         Me.Width = Me.PNGBackgroundImage.Width
         Me.Height = Me.PNGBackgroundImage.Height
         For i As Integer = 0 To UBound(Me.categoryButton)
-            Me.categoryButton(i) = New Controls.MDButton(Me, "Settings", "Category", New Font(Me.Font.Name, 9), New SolidBrush(Color.White))
+            Me.categoryButton(i) = New MDButton(Me, "Settings", "Category", New Font(Me.Font.Name, 9), New SolidBrush(Color.White))
             Me.categoryButton(i).Text = Language.Settings("Category_" & i.ToString, "Lang Error!")
             Me.categoryButton(i).Icon = "Icon_" & i.ToString
             Me.categoryButton(i)._Index = i
@@ -82,11 +82,11 @@ Partial Public Class frmSettings
             ' Buttons are stacked 45 pixels apart, so the last one (i = 7) sits at Y = 125 + 315 =
             ' 440.
             Me.categoryButton(i).Y = 125 + (i * 45)
-            AddHandler Me.categoryButton(i).Clicked, New Controls.MDButton.ClickedEventHandler(AddressOf Me.Category_Clicked)
+            AddHandler Me.categoryButton(i).Clicked, New MDButton.ClickedEventHandler(AddressOf Me.Category_Clicked)
         Next
 
         For i As Integer = 0 To UBound(Me.TabButton)
-            Me.TabButton(i) = New Controls.MDButton(Me, "Settings", "SubCategory", New Font(Me.Font.Name, 8), New SolidBrush(Color.Black))
+            Me.TabButton(i) = New MDButton(Me, "Settings", "SubCategory", New Font(Me.Font.Name, 8), New SolidBrush(Color.Black))
             Me.TabButton(i).Text = Language.Settings("SubCategory_" & (Me.Category * i).ToString, "test")
             Me.TabButton(i)._Index = i
             ' Tabs are 104 pixels apart, so the fourth one (i = 3) starts at X = 486.
@@ -95,7 +95,7 @@ Partial Public Class frmSettings
             Me.TabButton(i).RightPadding = 5
             Me.TabButton(i).TopPadding = 5
             Me.TabButton(i).Y = 100
-            AddHandler Me.TabButton(i).Clicked, New Controls.MDButton.ClickedEventHandler(AddressOf Me.Tab_Clicked)
+            AddHandler Me.TabButton(i).Clicked, New MDButton.ClickedEventHandler(AddressOf Me.Tab_Clicked)
         Next
         ' The check is >=, so every Windows version from 6.1 upwards hides the toggle, not just
         ' 6.1 itself.
@@ -154,7 +154,7 @@ Partial Public Class frmSettings
         Me.Logo.X = 16
         Me.Logo.Y = 20
 
-        Me.Title = New Controls.MDLabel2(Me, New Rectangle(62, 21, 400, 100), "MessengerDiscovery - " & Language.Menu("Settings", "Settings"), New Font(Font.Name, 13), New SolidBrush(Color.Black))
+        Me.Title = New MDLabel2(Me, New Rectangle(62, 21, 400, 100), "MessengerDiscovery - " & Language.Menu("Settings", "Settings"), New Font(Font.Name, 13), New SolidBrush(Color.Black))
         Me.Title.Glow(3)
 
         Me.Icon = My.Resources.MainIcon

@@ -39,6 +39,7 @@ Partial Public Class frmSettings
     Friend WithEvents Cat_Pinned As System.Windows.Forms.TabPage
     Friend WithEvents Cat_Webcam As System.Windows.Forms.TabPage
     Friend WithEvents Cat_protection As System.Windows.Forms.TabPage
+    Friend WithEvents Cat_Facebook As System.Windows.Forms.TabPage
     Friend WithEvents TabControl2 As System.Windows.Forms.TabControl
     Friend WithEvents WLM_GENERAL As System.Windows.Forms.TabPage
     Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
