@@ -359,7 +359,7 @@ Partial Class frmSettings
         Me.TabPage6.Location = New System.Drawing.Point(4, 22)
         Me.TabPage6.Name = "TabPage6"
         Me.TabPage6.Size = New System.Drawing.Size(437, 449)
-        Me.TabPage6.Text = "Conversation window"
+        Me.TabPage6.Text = "Window"
         Me.TabPage1.Controls.Add(Me.ChatNameLabel)
         Me.TabPage1.Controls.Add(Me.ChatName)
         Me.TabPage1.Controls.Add(Me.InfoBox5)
