@@ -70,12 +70,12 @@ Public Class FacebookIMWindow
 
         Me.Icon = My.Resources.MainIcon
 
-        Dim strPath As String = MDMain.DataPath & "\Facebook\chattitle.png"
+        Dim strPath As String = MDMain.DataPath & "/Facebook/chattitle.png"
         ' Image.FromFile keeps the file locked while the image exists, and throws if the file is
         ' missing, which ends construction.
         Me.BGImage = Image.FromFile(strPath)
 
-        Me.footerImage = CType(Image.FromFile(MDMain.DataPath & "\Facebook\chatfooter.png"), Bitmap)
+        Me.footerImage = CType(Image.FromFile(MDMain.DataPath & "/Facebook/chatfooter.png"), Bitmap)
 
         ResourceManager = New FBResourceManager
         Me.MDButton = New MDButton2(Me, "Facebook", "MDButton")

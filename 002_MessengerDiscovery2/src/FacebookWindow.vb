@@ -152,7 +152,7 @@ Public Class FacebookWindow
                                   New Font(Font.Name, 10), _
                                   Brushes.Gray)
 
-        Dim bgImagePath As String = MDMain.DataPath & "\Facebook\Background.png"
+        Dim bgImagePath As String = MDMain.DataPath & "/Facebook/Background.png"
 
         ' When Background.png is missing the constructor stops here. BGImage, the resize images
         ' and UserName stay Nothing, and the SignIn/SignOut handlers below are never attached.

@@ -31,7 +31,7 @@ Public Class MDAnimation
     'Construtor; specify what form to be drawn on, where to get the image and how many frames, and the refresh rate.
     Sub New(ByVal Parent As Form, ByVal ResourcePath As String, ByVal ResourceName As String, ByVal Frames As Integer, ByVal FPS As Integer)
         fParent = Parent
-        szFilePath = MDMain.DataPath & "\" & ResourcePath & "\" & ResourceName & ".png"
+        szFilePath = MDMain.DataPath & "/" & ResourcePath & "/" & ResourceName & ".png"
         ' Without the file, Image stays Nothing and Paint draws nothing.
         If Not IO.File.Exists(szFilePath) Then Exit Sub
         Image = Drawing.Image.FromFile(szFilePath)

@@ -176,7 +176,7 @@ Public Class MDButton
 
     Private Sub PaintButton(ByVal e As Graphics)
         ' Icon files are looked up under this folder as Category\Name_Icon.png.
-        Dim path As String = MDMain.DataPath & "\"
+        Dim path As String = MDMain.DataPath & "/"
         Dim Index As Integer
 
         ' Inactive and Focus both use frame 0. The frame order in the sprite is normal, hover,
@@ -211,7 +211,7 @@ Public Class MDButton
         ' The icon loads lazily on the first paint. A missing file clears _strIcon, so the file is
         ' not probed again and the text box falls back to the padded layout.
         If _strIcon IsNot Nothing AndAlso IconImage Is Nothing Then
-            Dim path2 As String = path & _strCategory & "\" & _strName & "_" & _strIcon & ".png"
+            Dim path2 As String = path & _strCategory & "/" & _strName & "_" & _strIcon & ".png"
             If IO.File.Exists(path2) Then
                 IconImage = Image.FromFile(path2)
 
@@ -297,9 +297,9 @@ Public Class MDButton
             _Font = fFont
             ' Without the sprite file, Width and Height stay 0. The button then draws nothing and
             ' hits only at (X, Y).
-            Dim path As String = MDMain.DataPath & "\" & _strCategory & "\" & _strName & ".png"
+            Dim path As String = MDMain.DataPath & "/" & _strCategory & "/" & _strName & ".png"
             If IO.File.Exists(path) Then
-                ButtonImage = Image.FromFile(MDMain.DataPath & "\" & _strCategory & "\" & _strName & ".png")
+                ButtonImage = Image.FromFile(MDMain.DataPath & "/" & _strCategory & "/" & _strName & ".png")
                 If ButtonImage IsNot Nothing Then
                     ' Each frame is a quarter of the strip. For example, a 400 px wide image gives
                     ' Width 100.

@@ -35,7 +35,7 @@ Public Class MDButton2
     Public Sub New(ByVal Parent As Form, ByVal ResourcePath As String, ByVal ResourceName As String)
         fParent = Parent
 
-        szFilePath = MDMain.DataPath & "\" & ResourcePath & "\" & ResourceName & ".png"
+        szFilePath = MDMain.DataPath & "/" & ResourcePath & "/" & ResourceName & ".png"
         If Not IO.File.Exists(szFilePath) Then Exit Sub
         Image = Image.FromFile(szFilePath)
         ' The strip holds four equal frames side by side.

@@ -29,7 +29,7 @@ Public Class frmContacts
 
             Me.BackColor = RegistrySettings.GetWLMColour(MDMain.Instance)
 
-            Dim strImageLeft As String = MDMain.DataPath & "\Contacts\Background.png"
+            Dim strImageLeft As String = MDMain.DataPath & "/Contacts/Background.png"
             Dim Image As Image = Image.FromFile(strImageLeft)
             Me.BackgroundImage = Image
             Me.BackgroundImageLayout = ImageLayout.None
@@ -275,7 +275,7 @@ Public Class frmContacts
     ''' Builds the path DataPath\Contacts\&lt;name&gt;.png.
     ''' </summary>
     Private Function Resource(ByVal strName As String) As String
-        Return MDMain.DataPath & "\Contacts\" & strName & ".png"
+        Return MDMain.DataPath & "/Contacts/" & strName & ".png"
     End Function
 
     Private Sub CloseButton_Click(ByVal index As Integer) Handles CloseButton.Clicked

@@ -41,7 +41,7 @@ Partial Public Class frmSettings
 
         Me.SuspendLayout()
         Me.BackColor = RegistrySettings.GetWLMColour(MDMain.Instance)
-        Dim xBackgroundImage As String = MDMain.DataPath & "\Settings\Background.png"
+        Dim xBackgroundImage As String = MDMain.DataPath & "/Settings/Background.png"
         ' Bitmap.FromFile keeps the file locked while the image is alive. A missing file throws
         ' here and the form is never constructed.
         Me.PNGBackgroundImage = System.Drawing.Bitmap.FromFile(xBackgroundImage)

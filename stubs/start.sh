@@ -1,0 +1,17 @@
+#!/bin/bash
+# Starts the program against the stand-ins on this machine: the messenger server (ports 18630 and
+# 18631) and the web services (port 8090) in the background, then the program under Xvfb with
+# MONO_IOMAP=all, stubs/local.config beside it and stubs/bin (xdg-open) first on the PATH.
+# Extra arguments go to the web services (e.g. --account alice@example.com:secret:Alice).
+set -e
+root=$(cd "$(dirname "$0")/.." && pwd)
+cd "$root"
+[ -f stubs/win32/libmdwin32.so ] || gcc -shared -fPIC -O2 -o stubs/win32/libmdwin32.so stubs/win32/win32.c -ldl
+dotnet build MessengerDiscovery2.sln -v q -nologo
+out=002_MessengerDiscovery2/src/bin/Debug/net48
+cp stubs/local.config "$out/"
+mono stubs/MessengerServer/bin/Debug/net48/MessengerServer.exe 18630 18631 > /tmp/messenger-server.log 2>&1 &
+mono stubs/WebServices/bin/Debug/net48/WebServices.exe --port 8090 "$@" > /tmp/web-services.log 2>&1 &
+trap 'kill $(jobs -p) 2>/dev/null' EXIT
+cd "$out"
+PATH="$root/stubs/bin:$PATH" MONO_IOMAP=all xvfb-run -n "${MD_DISPLAY:-99}" -s "-screen 0 1280x1024x24" mono MessengerDiscovery2.exe
