@@ -14,4 +14,6 @@ mono stubs/MessengerServer/bin/Debug/net48/MessengerServer.exe 18630 18631 > /tm
 mono stubs/WebServices/bin/Debug/net48/WebServices.exe --port 8090 "$@" > /tmp/web-services.log 2>&1 &
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
 cd "$out"
-PATH="$root/stubs/bin:$PATH" MONO_IOMAP=all xvfb-run -n "${MD_DISPLAY:-99}" -s "-screen 0 1280x1024x24" mono MessengerDiscovery2.exe
+# trayer (Debian package) is the system tray the tray icon docks in, where it is installed.
+PATH="$root/stubs/bin:$PATH" MONO_IOMAP=all xvfb-run -n "${MD_DISPLAY:-99}" -s "-screen 0 1280x1024x24 -ac" \
+  sh -c '(command -v trayer >/dev/null && trayer --edge top --align right --widthtype request --height 24 &); sleep 1; exec mono MessengerDiscovery2.exe'

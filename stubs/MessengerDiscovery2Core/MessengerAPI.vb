@@ -78,6 +78,11 @@ Namespace MessengerDiscovery2Core
         End Sub
 
         Public Class Wrapper
+            ''' <summary>Using the API starts the outer class, and so the channel.</summary>
+            Shared Sub New()
+                If listener Is Nothing Then Return
+            End Sub
+
             Public Enum WLMStatus
                 WLMStatus_Online
                 WLMStatus_Busy
@@ -141,6 +146,10 @@ Namespace MessengerDiscovery2Core
         End Class
 
         Public Class Toasts
+            Shared Sub New()
+                If listener Is Nothing Then Return
+            End Sub
+
             Public Shared Event ToastClicked As ToastClickedEventHandler
             Public Shared Event ToastOptionsClicked As ToastOptionsClickedEventHandler
             Public Shared Event ToastClosed As ToastClosedEventHandler
