@@ -634,19 +634,22 @@ namespace FacebookChat
                 resStr = sr.ReadToEnd();
                 sr.Close();
                 // When the login redirects to machine setup, the page is fetched and then a
-                // machine name is posted to it. Neither response body is read, and the login
-                // outcome is still decided from the first POST's body and cookies.
+                // machine name is posted to it. Neither response body is read (each is closed to free
+                // its connection), and the login outcome is still decided from the first POST's
+                // body and cookies.
                 if (!string.IsNullOrEmpty(Location) && res.Headers["Location"].StartsWith(FacebookHTTP.Url(@"https://login.facebook.com/loginnotify/setup_machine.php")))
                 {
                     req = FacebookHTTP.Request(Location);
                     req.Timeout = 15000;
                     res = (System.Net.HttpWebResponse)req.GetResponse();
+                    res.Close();
 
                     poststr = "machinename=MessengerDiscovery&remembercomputer=1";
                     req = FacebookHTTP.Request(Location);
                     req.Timeout = 15000;
                     FacebookHTTP.SetRequestPost(ref req, poststr);
                     res = (System.Net.HttpWebResponse)req.GetResponse();
+                    res.Close();
                 }
                 // The order of these checks matters. A captcha page is reported as LogInExceeded
                 // even if cookies were set. The word "password" counts as a rejection only when no

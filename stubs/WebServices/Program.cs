@@ -20,7 +20,7 @@ namespace WebServices
             for (int i = 0; i + 1 < args.Length; i += 2)
                 if (args[i] == "--port") port = int.Parse(args[i + 1]);
                 else if (args[i] == "--account") accounts.Add(args[i + 1]);
-            Start(port, accounts);
+            Start(port, new FacebookService(accounts));
             Console.WriteLine("Listening on http://127.0.0.1:{0}/", port);
             Thread.Sleep(Timeout.Infinite);
         }
@@ -29,11 +29,11 @@ namespace WebServices
         /// Starts the services on the port; each request is answered on its own thread by the
         /// service with the longest matching path prefix.
         /// </summary>
-        public static HttpListener Start(int port, IEnumerable<string> accounts)
+        public static HttpListener Start(int port, FacebookService facebook)
         {
             var services = new Dictionary<string, Action<HttpListenerContext>>
             {
-                { "/", new FacebookService(accounts).Handle },
+                { "/", facebook.Handle },
             };
             var listener = new HttpListener();
             listener.Prefixes.Add(string.Format("http://127.0.0.1:{0}/", port));
