@@ -1,7 +1,7 @@
 // Stands in for Facebook's web site and chat service as the FacebookChat library uses them: sign-in
 // (it checks only the passwords given on the command line), the chat popout's form values, the mobile
 // profile, visibility, the buddy list, the chat channel's long poll, sending, typing, chat windows,
-// status messages, fans, and the lite wall and info pages. The library sends every
+// status messages, fans, the lite wall and info pages, and placeholder buddy pictures. The library sends every
 // https://*.facebook.com address here by path, so paths stand for the sub-domains.
 using System;
 using System.Collections.Generic;
@@ -79,6 +79,14 @@ namespace WebServices
             var form = HttpUtility.ParseQueryString(c.Request.HttpMethod == "POST" ? Program.Body(c) : "");
             if (path == "/login.php") { Login(c, form); return; }
             if (path == "/loginnotify/setup_machine.php") { Program.Reply(c, "<html><body>Name this computer</body></html>"); return; }
+            if (path.StartsWith("/pics/"))
+            {
+                // Every buddy picture is the same flat placeholder.
+                byte[] png = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAgAAAAICAIAAABLbSncAAAAEUlEQVR4nGOwjpyBFTEMLQkANztLARd3OeIAAAAASUVORK5CYII=");
+                c.Response.ContentType = "image/png";
+                c.Response.OutputStream.Write(png, 0, png.Length);
+                return;
+            }
 
             long uid;
             string header = c.Request.Headers["Cookie"] ?? "";
