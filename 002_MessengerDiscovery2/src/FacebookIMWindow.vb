@@ -1003,7 +1003,7 @@ Public Class FacebookIMWindow
         FlashWindow(Me.Handle, True)
     End Sub
 
-    Private Sub History_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs)
+    Private Sub History_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles History.LinkClicked
         Dim strURL As String = e.LinkText
 
         Try

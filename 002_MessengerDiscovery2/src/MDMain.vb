@@ -97,6 +97,7 @@ ByVal intCategory As Integer, ByVal intSubCategory As Integer)
     End Function
 
     Public Sub CloseMDToday()
+        If MDTodayWindow IsNot Nothing AndAlso Not MDTodayWindow.IsDisposed Then MDTodayWindow.Close()
     End Sub
 
     Private Sub Menu_EventLog_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Menu_EventLog.Click
@@ -127,6 +128,54 @@ ByVal intCategory As Integer, ByVal intSubCategory As Integer)
         Dim About As New frmEasterEgg
         About.Show()
     End Sub
+
+    ''' <summary>The Today window, shown at sign-in while the MDToday setting is on and from the tray menu.</summary>
+    Public MDTodayWindow As frmMDToday
+
+    Public Sub ShowMDToday()
+        If MDTodayWindow Is Nothing OrElse MDTodayWindow.IsDisposed Then MDTodayWindow = New frmMDToday
+        MDTodayWindow.Show()
+        MDTodayWindow.BringToFront()
+    End Sub
+
+    Private Sub MessengerDiscoveryTodayToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MessengerDiscoveryTodayToolStripMenuItem.Click
+        ShowMDToday()
+    End Sub
+
+    Private Sub HomeToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles HhhToolStripMenuItem.Click, MessengerDiscoveryHomeToolStripMenuItem.Click
+        Helpers.OpenURL(ConfigurationManager.AppSettings("HomeUrl"))
+    End Sub
+
+    Private Sub MessenegrDiscoveryTodayToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MessenegrDiscoveryTodayToolStripMenuItem.Click
+        Helpers.OpenURL(ConfigurationManager.AppSettings("TodayUrl"))
+    End Sub
+
+    Private Sub MessengerDisToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MessengerDisToolStripMenuItem.Click
+        Helpers.OpenURL(ConfigurationManager.AppSettings("ForumsUrl"))
+    End Sub
+
+    Private Sub MDMain_CheckForUpdate(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        Dim UpdateThread As New Thread(AddressOf CheckForUpdate)
+        UpdateThread.IsBackground = True
+        UpdateThread.Start()
+    End Sub
+
+    ''' <summary>Fetches the update record and offers it (forced when ForceUpdate) when its build is newer than this one.</summary>
+    Public Sub CheckForUpdate()
+        Try
+            Dim Record As Global.MessengerDiscovery2.Update
+            Using Response As WebResponse = WebRequest.Create(ConfigurationManager.AppSettings("UpdateUrl")).GetResponse()
+                Record = CType(New Xml.Serialization.XmlSerializer(GetType(Global.MessengerDiscovery2.Update)).Deserialize(Response.GetResponseStream()), Global.MessengerDiscovery2.Update)
+            End Using
+            If IsNewer(Record) Then Invoke(New MethodInvoker(Sub() Call New frmUpdate(Me, Record.DownloadURL, Record.WhatsNewURL, Record.ForceUpdate).Show()))
+        Catch ex As Exception
+            Console.WriteLine("Update check: " & ex.Message)
+        End Try
+    End Sub
+
+    Public Shared Function IsNewer(ByVal Record As Global.MessengerDiscovery2.Update) As Boolean
+        Return Record.VersionBuild > My.Application.Info.Version.Build
+    End Function
 
     Private Sub MDMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         TrayMenu.Visible = False

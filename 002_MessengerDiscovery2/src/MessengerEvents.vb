@@ -356,6 +356,7 @@ Public Class MessengerEvents
                 WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_InvisibleAppearingOffline)
             End If
 
+            If CurrentUser.Settings.MDToday Then MDMain.Instance.ShowMDToday()
             RaiseEvent SignIn()
         Catch ex As Exception
             MsgBox("RaiseSignIn error: " & ex.Message, MsgBoxStyle.Critical)

@@ -77,7 +77,7 @@ Public Class frmURLCheck
 
             Dim NamePairs As String = "url=" & Helpers.Base64Encode(strURL)
 
-            Dim request As HttpWebRequest = CType(WebRequest.Create("https://checkurl.phishtank.com/checkurl/"), HttpWebRequest)
+            Dim request As HttpWebRequest = CType(WebRequest.Create(System.Configuration.ConfigurationManager.AppSettings("URLCheckUrl")), HttpWebRequest)
             request.ContentType = "application/x-www-form-urlencoded"
             ' ContentLength must equal the bytes written. ASCII gives one byte per character, so
             ' the string length matches; "url=" plus 8 Base64 characters gives 12.

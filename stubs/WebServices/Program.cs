@@ -1,5 +1,6 @@
 // Stands in for the web services the program talks to, on one loopback HTTP port: the Facebook chat
-// service (FacebookService.cs). Each service takes the requests under its path prefix.
+// service (FacebookService.cs), the URL check service (UrlCheckService.cs) and the update service
+// (UpdateService.cs). Each service takes the requests under its path prefix.
 // Usage: mono WebServices.exe --port 8090 --account alice@example.com:secret:Alice --account ...
 using System;
 using System.Collections.Generic;
@@ -13,6 +14,9 @@ namespace WebServices
 {
     public static class Program
     {
+        /// <summary>The command line, read by the URL check and update services.</summary>
+        public static string[] Args = new string[0];
+
         static void Main(string[] args)
         {
             int port = 8090;
@@ -20,6 +24,7 @@ namespace WebServices
             for (int i = 0; i + 1 < args.Length; i += 2)
                 if (args[i] == "--port") port = int.Parse(args[i + 1]);
                 else if (args[i] == "--account") accounts.Add(args[i + 1]);
+            Args = args;
             Start(port, accounts);
             Console.WriteLine("Listening on http://127.0.0.1:{0}/", port);
             Thread.Sleep(Timeout.Infinite);
@@ -34,6 +39,8 @@ namespace WebServices
             var services = new Dictionary<string, Action<HttpListenerContext>>
             {
                 { "/", new FacebookService(accounts).Handle },
+                { "/checkurl/", new UrlCheckService(Args).Handle },
+                { "/update", new UpdateService(Args).Handle },
             };
             var listener = new HttpListener();
             listener.Prefixes.Add(string.Format("http://127.0.0.1:{0}/", port));
