@@ -204,6 +204,11 @@ Public Class Helpers
             ' callers get no error.
             Process.Start(URL)
         Catch ex As Exception
+            ' Mono's shell call finds no handler for a URL or folder; the desktop's opener takes it.
+            Try
+                Process.Start("xdg-open", """" & URL & """")
+            Catch
+            End Try
         End Try
     End Sub
 
