@@ -5,7 +5,7 @@
 Public Class frmMDToday
     Inherits Form
 
-    Private WithEvents lnkToday As New LinkLabel With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
+    Private WithEvents lnkToday As New LinkLabel With {.Location = New Point(12, 22), .AutoSize = True}
 
     Public Sub New()
         Text = "MessengerDiscovery Today"

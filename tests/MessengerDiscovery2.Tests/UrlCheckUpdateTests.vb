@@ -1,0 +1,106 @@
+Imports System.Collections.Specialized
+Imports System.Configuration
+Imports System.IO
+Imports System.Linq
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+
+''' <summary>The URL check, the update check and the Today window (issue 10).</summary>
+Public Class UrlCheckUpdateTests
+    ''' <summary>Serves one fixed answer on a free loopback port and returns its address.</summary>
+    Private Shared Function Serve(ByVal body As String) As String
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim url As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
+        probe.Stop()
+        Dim http As New HttpListener
+        http.Prefixes.Add(url)
+        http.Start()
+        Dim t As New Thread(Sub()
+                                Do
+                                    Dim c As HttpListenerContext = http.GetContext()
+                                    Dim data() As Byte = Encoding.UTF8.GetBytes(body)
+                                    c.Response.OutputStream.Write(data, 0, data.Length)
+                                    c.Response.Close()
+                                Loop
+                            End Sub)
+        t.IsBackground = True
+        t.Start()
+        Return url
+    End Function
+
+    ''' <summary>Points a setting at an address (the settings collection is read-only at run time).</summary>
+    Private Shared Sub SetSetting(ByVal key As String, ByVal value As String)
+        Dim coll As NameValueCollection = ConfigurationManager.AppSettings
+        GetType(NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(coll, False)
+        coll.Set(key, value)
+    End Sub
+
+    ''' <summary>Puts the xdg-open stand-in first on the PATH and returns its fresh log file.</summary>
+    Private Shared Function OpenLog() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(dir, "stubs/bin"))
+            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+        Loop
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(dir, "stubs/bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Dim log As String = Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("XDG_OPEN_LOG", log)
+        Return log
+    End Function
+
+    Private Shared Function WaitFor(ByVal cond As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 100
+            Application.DoEvents()
+            If cond() Then Return True
+            Thread.Sleep(50)
+        Next
+        Return False
+    End Function
+
+    Private Shared Function Check(ByVal answer As String, ByVal url As String) As frmURLCheck
+        SetSetting("URLCheckUrl", Serve(answer))
+        Dim checker As New frmURLCheck(TestHost.Main())
+        checker.strURL = url
+        checker.Check()
+        Return checker
+    End Function
+
+    <Fact>
+    Public Sub ListedUrlWarnsWithMoreInformationAndCleanOrUnverifiedOpens()
+        Dim log As String = OpenLog()
+        Check("<response><in_database>true</in_database><verified>true</verified><phish_detail_page>http://x/detail</phish_detail_page></response>", "http://evil.example/")
+        Dim warning As frmURLCheckPositive = Nothing
+        Assert.True(WaitFor(Function()
+                                warning = Application.OpenForms.OfType(Of frmURLCheckPositive).FirstOrDefault()
+                                Return warning IsNot Nothing
+                            End Function))
+        Assert.Equal("http://x/detail", warning.strURLMI)
+        warning.Close()
+
+        Check("<response><in_database>false</in_database></response>", "http://clean.example/")
+        Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length = 1))
+        Check("<response><in_database>true</in_database><verified>false</verified></response>", "http://unverified.example/")
+        Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2))
+        Assert.Equal({"http://clean.example/", "http://unverified.example/"}, File.ReadAllLines(log))
+    End Sub
+
+    <Fact>
+    Public Sub OnlyAGreaterBuildIsNewer()
+        Dim build As Integer = GetType(MDMain).Assembly.GetName().Version.Build
+        Assert.True(MDMain.IsNewer(New Update With {.VersionBuild = build + 1}))
+        Assert.False(MDMain.IsNewer(New Update With {.VersionBuild = build}))
+        Assert.False(MDMain.IsNewer(New Update With {.VersionBuild = build - 1}))
+    End Sub
+
+    <Fact>
+    Public Sub TodayWindowOpensAndCloseMDTodayClosesIt()
+        Dim m As MDMain = TestHost.Main()
+        m.ShowMDToday()
+        Assert.True(m.MDTodayWindow.Visible)
+        m.CloseMDToday()
+        Assert.True(m.MDTodayWindow.IsDisposed)
+    End Sub
+End Class
