@@ -135,14 +135,14 @@ Partial Public Class Alert
     End Sub
 
     ''' <summary>
-    ''' Builds AlertSkinsPath &amp; skin &amp; "\name.png" and falls back to the Default skin.
+    ''' Builds AlertSkinsPath &amp; skin &amp; "/name.png" and falls back to the Default skin.
     ''' The Default file is not checked, so if it is missing, the later Image.FromFile throws.
     ''' </summary>
     Private Function SkinFile(ByVal strFile As String) As String
-        SkinFile = mMain.Alerts.AlertSkinsPath & strSkin & "\" & strFile & ".png"
+        SkinFile = mMain.Alerts.AlertSkinsPath & strSkin & "/" & strFile & ".png"
 
         If File.Exists(SkinFile) = False Then
-            SkinFile = mMain.Alerts.AlertSkinsPath & "Default\" & strFile & ".png"
+            SkinFile = mMain.Alerts.AlertSkinsPath & "Default/" & strFile & ".png"
         End If
     End Function
 
@@ -150,7 +150,7 @@ Partial Public Class Alert
     ''' Unlike SkinFile, this looks only in the current skin and has no Default fallback.
     ''' </summary>
     Private Function SkinFileExists(ByVal strFile As String) As String
-        SkinFileExists = mMain.Alerts.AlertSkinsPath & strSkin & "\" & strFile & ".png"
+        SkinFileExists = mMain.Alerts.AlertSkinsPath & strSkin & "/" & strFile & ".png"
 
         Return File.Exists(SkinFileExists)
 

@@ -15,7 +15,7 @@ Public Class Alerts
     Private Delegate Sub DS_ShowFacebookAlert(ByVal Contact As FacebookChat.FacebookContact, ByVal strMyMSNObj As String, ByVal SoundFile As String)
     Public ReadOnly Property AlertSkinsPath() As String
         Get
-            Return System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\MessengerDiscovery 2\Alert Skins\"
+            Return System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "/MessengerDiscovery 2/Alert Skins/"
         End Get
     End Property
 
