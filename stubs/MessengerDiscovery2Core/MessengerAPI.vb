@@ -142,6 +142,11 @@ Namespace MessengerDiscovery2Core
 
         Public Class Toasts
             Public Shared Event ToastClicked As ToastClickedEventHandler
+
+            ''' <summary>The program's first use of the API hooks these events: reading listener runs the outer class's constructor, which starts listening.</summary>
+            Shared Sub New()
+                Dim started As Boolean = listener IsNot Nothing
+            End Sub
             Public Shared Event ToastOptionsClicked As ToastOptionsClickedEventHandler
             Public Shared Event ToastClosed As ToastClosedEventHandler
 
