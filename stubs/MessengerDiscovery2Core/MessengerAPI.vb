@@ -21,6 +21,7 @@ Namespace MessengerDiscovery2Core
         Private Shared listener As TcpListener
         Private Shared writer As StreamWriter
         Private Shared ReadOnly blocked As New List(Of String)
+        Private Shared ui As SynchronizationContext
 
         ''' <summary>Starts listening for the messenger client on first use.</summary>
         Shared Sub New()
@@ -64,10 +65,15 @@ Namespace MessengerDiscovery2Core
                         blocked.Remove(parts(1).ToLower)
                         If parts(2) = "1" Then blocked.Add(parts(1).ToLower)
                     End SyncLock
-                Case "TOASTCLICK" : Toasts.RaiseClicked(CInt(parts(1)))
-                Case "TOASTOPTIONS" : Toasts.RaiseOptionsClicked(CInt(parts(1)))
-                Case "TOASTCLOSE" : Toasts.RaiseClosed(CInt(parts(1)), CInt(parts(2)))
+                Case "TOASTCLICK" : OnUI(Sub() Toasts.RaiseClicked(CInt(parts(1))))
+                Case "TOASTOPTIONS" : OnUI(Sub() Toasts.RaiseOptionsClicked(CInt(parts(1))))
+                Case "TOASTCLOSE" : OnUI(Sub() Toasts.RaiseClosed(CInt(parts(1)), CInt(parts(2))))
             End Select
+        End Sub
+
+        ''' <summary>The messenger raises toast events on the thread that hooked them (the program's UI thread).</summary>
+        Private Shared Sub OnUI(ByVal raise As Action)
+            If ui Is Nothing Then raise() Else ui.Post(Sub(state) raise(), Nothing)
         End Sub
 
         Friend Shared Sub Send(ByVal line As String)
@@ -143,9 +149,9 @@ Namespace MessengerDiscovery2Core
         Public Class Toasts
             Public Shared Event ToastClicked As ToastClickedEventHandler
 
-            ''' <summary>The program's first use of the API hooks these events: reading listener runs the outer class's constructor, which starts listening.</summary>
+            ''' <summary>The program's first use of the API hooks these events: reading the outer class's field runs its constructor, which starts listening; their thread is kept for raising them.</summary>
             Shared Sub New()
-                Dim started As Boolean = listener IsNot Nothing
+                ui = SynchronizationContext.Current
             End Sub
             Public Shared Event ToastOptionsClicked As ToastOptionsClickedEventHandler
             Public Shared Event ToastClosed As ToastClosedEventHandler

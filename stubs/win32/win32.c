@@ -283,7 +283,7 @@ int PrintWindow(H hwnd, H hdc, H flags) { return 1; }
 H CreateRoundRectRgn(int l, int t, int r, int b, int w, int h) { return 1; }
 int SetWindowRgn(H hwnd, H rgn, int redraw) { return 1; }
 
-/* Writes the bitmap selected into hdcSrc to <dir>/alert-<hwnd>.png. */
+/* Writes the bitmap selected into hdcSrc to <dir>/alert-<hwnd>.png and tells its place on stderr. */
 int UpdateLayeredWindow(H hwnd, H hdcDst, void *pptDst, void *psize, H hdcSrc, void *pptSrc,
                         int crKey, void *pblend, int flags)
 {
@@ -304,6 +304,7 @@ int UpdateLayeredWindow(H hwnd, H hdcDst, void *pptDst, void *psize, H hdcSrc, v
     wchar16 wpath[4096];
     snprintf(path, sizeof path, "%s/alert-%ld.png", dir, (long)hwnd);
     utf16_from8(path, wpath, 4096);
+    if (pptDst) fprintf(stderr, "%s at %d,%d\n", path, ((int *)pptDst)[0], ((int *)pptDst)[1]);
     return save(image, wpath, &png, NULL) == 0;
 }
 
