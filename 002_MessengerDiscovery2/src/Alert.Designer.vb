@@ -55,6 +55,7 @@ Partial Class Alert
         Me.Controls.Add(Me.CloseButton)
         Me.Name = "Alert"
         Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "MessengerDiscovery Alert"
         Me.ResumeLayout(False)
 

@@ -392,10 +392,10 @@ Public Class MessengerEvents
                 If Not IsNothing(MDMain.Instance.CurrentSettingsWindow) AndAlso Not MDMain.Instance.CurrentSettingsWindow.IsDisposed Then MDMain.Instance.CurrentSettingsWindow.Close()
                 If Not IsNothing(MDMain.Instance.CurrentContactsWindow) AndAlso Not MDMain.Instance.CurrentContactsWindow.IsDisposed Then MDMain.Instance.CurrentContactsWindow.Close()
                 If CurrentUser.Settings.SignOutClear Then frmEventLog.Instance.lstEvents.Items.Clear()
+                If Not MDMain.Instance.PinnedContacts Is Nothing Then MDMain.Instance.PinnedContacts.UnloadPinnedContacts()
                 UserSettings.Save()
                 frmEventLog.Instance.TopMost = False
                 frmEventLog.Instance.Hide()
-                If Not MDMain.Instance.PinnedContacts Is Nothing Then MDMain.Instance.PinnedContacts.UnloadPinnedContacts()
 
                 MDMain.Instance.CloseMDToday()
                 MDMain.Instance.SignInOfflineInterval = 0
