@@ -152,10 +152,6 @@ Namespace MessengerDiscovery2Core
         End Class
 
         Public Class Toasts
-            Shared Sub New()
-                If listener Is Nothing Then Return
-            End Sub
-
             Public Shared Event ToastClicked As ToastClickedEventHandler
 
             ''' <summary>The program's first use of the API hooks these events: reading the outer class's field runs its constructor, which starts listening; their thread is kept for raising them.</summary>
