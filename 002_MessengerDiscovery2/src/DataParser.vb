@@ -242,8 +242,11 @@ Public Class DataParser
         Case "PRP"
           Dim strParams() As String = Split(strData, " ")
           If strParams(2) = "MFN" Then
+            ' The first name sent after start is the user's own, not a change.
+            Dim blChanged As Boolean = CurrentUser.FriendlyName IsNot Nothing AndAlso CurrentUser.FriendlyNameEncoded <> strParams(3)
             CurrentUser.FriendlyNameEncoded = strParams(3)
             CurrentUser.FriendlyName = Helpers.URLDecode(CurrentUser.FriendlyNameEncoded)
+            If blChanged Then MessengerEvents.Event_UserPropertyChange(Connection, MessengerEvents.ContactProperty.FriendlyName)
             Exit Select
           End If
 

@@ -131,4 +131,18 @@ ByVal intCategory As Integer, ByVal intSubCategory As Integer)
     Private Sub MDMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         TrayMenu.Visible = False
     End Sub
+
+    Private WithEvents tmrAutoUnblock As New System.Windows.Forms.Timer With {.Interval = 1000, .Enabled = True}
+
+    ''' <summary>Unblocks each contact of the user's AutoUnblockList (filled by frmUnblock) once its UnblockDateTime has passed.</summary>
+    Private Sub tmrAutoUnblock_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAutoUnblock.Tick
+        If Not Online OrElse CurrentUser.Settings Is Nothing Then Exit Sub
+        For Each strEmail As String In CurrentUser.Settings.AutoUnblockList.ToArray()
+            If ContactHandler.Find(strEmail, True).UnblockDateTime <= Now Then
+                WLMAPI.Block(strEmail, False)
+                CurrentUser.Settings.AutoUnblockList.Remove(strEmail)
+                UserSettings.Save()
+            End If
+        Next
+    End Sub
 End Class

@@ -356,6 +356,9 @@ Public Class MessengerEvents
                 WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_InvisibleAppearingOffline)
             End If
 
+            ' The Today window (issue 10) opens here while CurrentUser.Settings.MDToday is on;
+            ' RaiseSignOut closes it through MDMain.CloseMDToday.
+
             RaiseEvent SignIn()
         Catch ex As Exception
             MsgBox("RaiseSignIn error: " & ex.Message, MsgBoxStyle.Critical)

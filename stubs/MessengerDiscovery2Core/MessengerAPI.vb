@@ -35,6 +35,10 @@ Namespace MessengerDiscovery2Core
             End Try
         End Sub
 
+        ''' <summary>Does nothing itself: calling it runs the shared constructor above, which the nested classes' members don't.</summary>
+        Friend Shared Sub Start()
+        End Sub
+
         Private Shared Sub AcceptClients()
             Do
                 Dim client As TcpClient = listener.AcceptTcpClient()
@@ -48,7 +52,8 @@ Namespace MessengerDiscovery2Core
                         Received(line)
                         line = reader.ReadLine()
                     Loop
-                Catch
+                Catch ex As Exception
+                    Console.WriteLine("Bridge channel: " & ex.ToString())
                 End Try
                 writer = Nothing
             Loop
@@ -88,6 +93,10 @@ Namespace MessengerDiscovery2Core
                 WLMStatus_Idle
                 WLMStatus_InvisibleAppearingOffline
             End Enum
+
+            Shared Sub New()
+                Start()
+            End Sub
 
             Public Shared Event OnSignIn As SignInHandler
             Public Shared Event OnSignOut As SignOutHandler
@@ -141,6 +150,10 @@ Namespace MessengerDiscovery2Core
         End Class
 
         Public Class Toasts
+            Shared Sub New()
+                Start()
+            End Sub
+
             Public Shared Event ToastClicked As ToastClickedEventHandler
             Public Shared Event ToastOptionsClicked As ToastOptionsClickedEventHandler
             Public Shared Event ToastClosed As ToastClosedEventHandler
