@@ -480,8 +480,7 @@ Public Class MessengerEvents
 
                 End If
                 If Not Target Is Nothing Then Target.CopyDisplayPicture()
-            ' Like the dp case, this has no Return, so after copying, the command is still passed
-            ' on to plugins, and their result is returned.
+                Return True
             Case "copy", Language.Commands("Copy", "copy")
                 Dim Target As Contact = Connection.Members(0)
                 If Connection.Members.Count = 2 AndAlso Target.Email = CurrentUser.Email Then Target = Connection.Members(1)
@@ -491,6 +490,7 @@ Public Class MessengerEvents
                 End If
 
                 If Not Target Is Nothing Then Target.CopyAllProperties()
+                Return True
 
             Case "available", Language.Commands("Available", "available")
                 WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_Online)
