@@ -343,7 +343,8 @@ Public Class MessengerEvents
             MessengerDiscovery2Core.Settings.values.LastNN = CurrentUser.Settings.LastNN
 
             CurrentUser.AsContact.LogEvent(Language.EventLog("SignedIn", "Signed in"), frmEventLog.MD_EVENTLOG_ICON.MD_ONLINE_ICON)
-            MDMain.Instance.TrayMenu.Text = "MessengerDiscovery 2 - " & CurrentUser.Email
+            ' A tray text is at most 63 characters, so a long address is cut.
+            MDMain.Instance.TrayMenu.Text = Left("MessengerDiscovery 2 - " & CurrentUser.Email, 63)
             MDMain.Instance.TrayMenu.Icon = My.Resources.TrayIcon_Online
             frmEventLog.Instance.TopMost = CurrentUser.Settings.EventLogOnTop
             If CurrentUser.Settings.EventLogOnTop Then frmEventLog.Instance.Show()

@@ -178,7 +178,8 @@ Public Class WLMConnection
                     End If
                 Else
                     Parser.ParseOutgoing(strData)
-                    ServerWriteLine(strData)
+                    ' A line the parser dropped (an undone idle status) is not sent as a blank line.
+                    If strData <> Nothing Then ServerWriteLine(strData)
                 End If
                 strData = streamreader.ReadLine()
             Loop

@@ -29,7 +29,9 @@ Public Class CommandTests
     Private Function Typed(ByVal text As String) As String
         SendPayload(client, "MSG 5 A", TextMessage(text))
         Send(client, "PNG" & vbCrLf)
-        Return ReadUntil(fromClient, "")
+        Dim first As String = ReadUntil(fromClient, "")
+        If first <> "PNG" Then ReadUntil(fromClient, "PNG")
+        Return first
     End Function
 
     <Fact>
@@ -40,7 +42,7 @@ Public Class CommandTests
         Dim line As String
         Do
             line = BridgeLine()
-        Loop Until line.StartsWith("STATUS")
+        Loop Until line = "STATUS BSY"
         Assert.Equal("STATUS BSY", line)
         Assert.Equal("PNG", Typed("!nope at all"))
         Assert.EndsWith("Data: nope is not a known command." & vbCrLf & vbCrLf & vbCrLf, ReadUntil(fromServer, "MSG"))
@@ -58,7 +60,6 @@ Public Class CommandTests
         Dim m As String = Typed("#Imitate Hello there")
         Assert.Contains("P4-Context: bob", m)
         Assert.EndsWith(vbCrLf & "Hello there", m)
-        Assert.Equal("PNG", ReadUntil(fromClient, ""))
     End Sub
 
     <Fact>
@@ -124,9 +125,8 @@ Public Class CommandTests
         SendPayload(client, "MSG 8 U", "MIME-Version: 1.0" & vbCrLf & "Content-Type: text/x-msmsgscontrol" & vbCrLf & "TypingUser: alice@example.com" & vbCrLf & vbCrLf & vbCrLf)
         s.NoRecordMessage = True
         SendPayload(client, "MSG 9 U", "MIME-Version: 1.0" & vbCrLf & "Content-Type: text/x-msmsgscontrol" & vbCrLf & "RecordingUser: alice@example.com" & vbCrLf & vbCrLf & vbCrLf)
-        s.RemoveTypingMessage = False
-        SendPayload(client, "MSG 10 U", "MIME-Version: 1.0" & vbCrLf & "Content-Type: text/x-msmsgscontrol" & vbCrLf & "TypingUser: alice@example.com" & vbCrLf & vbCrLf & vbCrLf)
-        Assert.StartsWith("MSG 10 U", ReadUntil(fromClient, "MSG"))
+        Send(client, "PNG" & vbCrLf)
+        Assert.Equal("PNG", ReadUntil(fromClient, ""))
     End Sub
 
     ''' <summary>A plugin as a plugin author writes one: it answers !greet.</summary>

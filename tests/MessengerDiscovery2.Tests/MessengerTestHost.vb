@@ -3,6 +3,10 @@ Imports System.Net.Sockets
 Imports System.Threading
 Imports System.Windows.Forms
 
+' The program's parts are shared statics (MDMain.Instance, CurrentUser.Settings), and two threads
+' building forms at once upset Mono's drawing: the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The hidden main form and the event log on a thread of their own that pumps messages, as the
 ''' program has them, so the parts that Invoke onto the UI thread run; the bridge channel on a free

@@ -44,7 +44,7 @@ Public Class MessengerTests
     <Fact>
     Public Sub SignInLoadsTheUsersSettingsAndSignOutSavesThemAndClearsTheLog()
         UiMain()
-        CurrentUser.Email = "signin-test-" & Guid.NewGuid().ToString("N") & "@example.com"
+        CurrentUser.Email = "si-" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
         Dim m As MDMain = MDMain.Instance
         Try
             OnUi(Sub() MessengerEvents.RaiseSignIn())
