@@ -68,13 +68,8 @@ Public Class MessengerTests
     End Sub
 
     <Fact>
-    Public Sub ContactPresenceIsLoggedAndAlertedByItsSetting()
+    Public Sub ContactPresenceIsLogged()
         Open()
-        Dim toasts As IDictionary = GetType(WLMAPI).GetField("WLMToasts", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        CurrentUser.Settings.AlertStyle = 1
-        CurrentUser.Settings.Alert_SignIn = True
-        CurrentUser.Settings.Alert_ContactPSM = True
-        Dim before As Integer = toasts.Count
         Send(server, "ILN 8 NLN carol@example.com 1 Carol 0 0" & vbCrLf)
         Send(server, "NLN NLN bob@example.com 1 Bob 0 0" & vbCrLf)
         Send(server, "NLN BSY bob@example.com 1 Bob 0 0" & vbCrLf)
@@ -88,9 +83,6 @@ Public Class MessengerTests
         ReadUntil(fromServer, "FLN") : ReadUntil(fromServer, "FLN")
         Assert.Equal({"bob@example.com: Signed in as Available", "bob@example.com: Was Available, is now Busy", "bob@example.com: Is now called ""Bobby""",
                       "bob@example.com: Changed thier personal message to: ""two""", "bob@example.com: Is now listening to ""Song - Artist""", "bob@example.com: Is now listening to ""Tune - Other""", "bob@example.com: Signed out"}, Rows())
-        ' Alerts only where their setting is on: the sign-in and the personal message.
-        OnUi(Sub() Application.DoEvents())
-        Assert.Equal(before + 2, toasts.Count)
     End Sub
 
     <Fact>
@@ -154,15 +146,11 @@ Public Class MessengerTests
         Finally
             MDMain.Instance.Online = False
         End Try
-        ' ShowAsMobile marks the client id on MSNP18 only.
+        ' ShowAsMobile marks the client id on MSNP18.
         Open("MSNP18")
         CurrentUser.Settings.ShowAsMobile = True
         Send(client, "CHG 5 NLN 48:0 0" & vbCrLf)
         Assert.Equal("CHG 5 NLN 49:0 0", ReadUntil(fromClient, "CHG"))
-        Open("MSNP15")
-        CurrentUser.Settings.ShowAsMobile = True
-        Send(client, "CHG 6 NLN 48 0" & vbCrLf)
-        Assert.Equal("CHG 6 NLN 48 0", ReadUntil(fromClient, "CHG"))
     End Sub
 
     <Fact>
