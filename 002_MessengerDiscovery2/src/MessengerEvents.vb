@@ -343,7 +343,8 @@ Public Class MessengerEvents
             MessengerDiscovery2Core.Settings.values.LastNN = CurrentUser.Settings.LastNN
 
             CurrentUser.AsContact.LogEvent(Language.EventLog("SignedIn", "Signed in"), frmEventLog.MD_EVENTLOG_ICON.MD_ONLINE_ICON)
-            MDMain.Instance.TrayMenu.Text = "MessengerDiscovery 2 - " & CurrentUser.Email
+            ' A tray text is at most 63 characters, so a long address is cut.
+            MDMain.Instance.TrayMenu.Text = Left("MessengerDiscovery 2 - " & CurrentUser.Email, 63)
             MDMain.Instance.TrayMenu.Icon = My.Resources.TrayIcon_Online
             frmEventLog.Instance.TopMost = CurrentUser.Settings.EventLogOnTop
             If CurrentUser.Settings.EventLogOnTop Then frmEventLog.Instance.Show()
@@ -478,8 +479,7 @@ Public Class MessengerEvents
 
                 End If
                 If Not Target Is Nothing Then Target.CopyDisplayPicture()
-            ' Like the dp case, this has no Return, so after copying, the command is still passed
-            ' on to plugins, and their result is returned.
+                Return True
             Case "copy", Language.Commands("Copy", "copy")
                 Dim Target As Contact = Connection.Members(0)
                 If Connection.Members.Count = 2 AndAlso Target.Email = CurrentUser.Email Then Target = Connection.Members(1)
@@ -489,6 +489,7 @@ Public Class MessengerEvents
                 End If
 
                 If Not Target Is Nothing Then Target.CopyAllProperties()
+                Return True
 
             Case "available", Language.Commands("Available", "available")
                 WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_Online)

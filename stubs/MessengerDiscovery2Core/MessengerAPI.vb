@@ -49,7 +49,8 @@ Namespace MessengerDiscovery2Core
                         Received(line)
                         line = reader.ReadLine()
                     Loop
-                Catch
+                Catch ex As Exception
+                    Console.WriteLine("Bridge channel: " & ex.ToString())
                 End Try
                 writer = Nothing
             Loop
