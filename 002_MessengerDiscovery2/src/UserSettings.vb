@@ -8,6 +8,11 @@ Public Class UserSettings
         _values = New CurrentUserSettings
         CreateSavePath()
         LoadFromFile(Path)
+        ' Alert skins queued for deletion in the settings window go at this next start.
+        For Each skin As String In _values.DeleteSkin
+            If IO.Directory.Exists(MDMain.Instance.Alerts.AlertSkinsPath & skin) Then IO.Directory.Delete(MDMain.Instance.Alerts.AlertSkinsPath & skin, True)
+        Next
+        _values.DeleteSkin.Clear()
         ContactHandler.Load()
     End Sub
     Public Shared Sub Save()

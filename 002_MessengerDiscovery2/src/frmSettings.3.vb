@@ -30,10 +30,9 @@ Partial Public Class frmSettings
             SuspendLayout()
             Category = intCategory
             MainCategory.SelectedTab = MainCategory.TabPages.Item(intCategory)
-            MainCategory.Left = 0
-            MainCategory.Top = 0
-            MainCategory.Width = ClientRectangle.Width
-            MainCategory.Height = ClientRectangle.Height
+            ' The pages show through the 430 x 450 area at (180, 128) only, the rest of the form
+            ' being its own painted background and buttons.
+            MainCategory.Bounds = New Rectangle(180, 128, 430, 450)
 
             Dim tab As TabControl = Nothing
             ' Only the first TabControl on the category page is used. If the page has none, the

@@ -555,7 +555,7 @@ Partial Public Class frmSettings
         End If
     End Sub
 
-    Private Sub frmSettings_Activated(sender As Object, e As System.EventArgs)
+    Private Sub frmSettings_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated
         ' FormClosed sets these buttons to Nothing, so a late Activate or Deactivate returns
         ' instead of failing.
         If CloseButton Is Nothing Then Return
@@ -564,14 +564,14 @@ Partial Public Class frmSettings
         Logo.State = MDButton.ButtonState.Focus
     End Sub
 
-    Private Sub frmSettings_Deactivate(sender As Object, e As System.EventArgs)
+    Private Sub frmSettings_Deactivate(sender As Object, e As System.EventArgs) Handles Me.Deactivate
         If CloseButton Is Nothing Then Return
         CloseButton.State = MDButton.ButtonState.NoFocus
         MinButton.State = MDButton.ButtonState.NoFocus
         Logo.State = MDButton.ButtonState.NoFocus
     End Sub
 
-    Private Sub frmSettings_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmSettings_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         PinnedContacts = Nothing
         AlertFilter = Nothing
         Logo = Nothing
@@ -592,7 +592,7 @@ Partial Public Class frmSettings
         Next
     End Sub
 
-    Private Sub frmSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Button1 becomes first in the tab order.
         Button1.TabIndex = 0
         ' Apply starts disabled until a setting changes.

@@ -134,15 +134,13 @@ Partial Public Class frmSettings
             Next
             If TC Is Nothing Then Exit Sub
 
-            TC.Left = 172
-            TC.Top = 84
+            ' Placed as on a page at the form's origin, MainCategory itself sitting at (180, 128).
+            TC.Left = 172 - 180
+            TC.Top = 84 - 128
             TC.Width = 445
             TC.Height = 475
         Next
 
-        ' Painting and mouse input for MainCategory are cut to this 430 x 450 rectangle at (180,
-        ' 128) in its own coordinates. Anything outside it is neither drawn nor clickable.
-        Me.MainCategory.Region = New System.Drawing.Region(New RectangleF(180, 128, 430, 450))
         ' Example: with a form 640 wide and a 30-wide close button, X = 640 - 30 - 9 = 601.
         Me.CloseButton.X = Me.Width - Me.CloseButton.Width - 9
         Me.CloseButton.Y = 1

@@ -89,6 +89,11 @@ Namespace MessengerDiscovery2Core
                 WLMStatus_InvisibleAppearingOffline
             End Enum
 
+            ''' <summary>Hooking the sign-in events opens the channel, so the client's sign-in reaches them.</summary>
+            Shared Sub New()
+                System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(MessengerAPI).TypeHandle)
+            End Sub
+
             Public Shared Event OnSignIn As SignInHandler
             Public Shared Event OnSignOut As SignOutHandler
 
