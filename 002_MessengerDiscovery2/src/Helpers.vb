@@ -204,6 +204,12 @@ Public Class Helpers
             ' callers get no error.
             Process.Start(URL)
         Catch ex As Exception
+            ' Mono's shell execute finds the desktop's opener on the PATH but does not run it, so
+            ' it is run here.
+            Try
+                Process.Start("xdg-open", """" & URL & """")
+            Catch
+            End Try
         End Try
     End Sub
 

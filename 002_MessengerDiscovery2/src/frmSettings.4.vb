@@ -334,7 +334,7 @@ Partial Public Class frmSettings
             mnuPinSkin.Items.Clear()
 
             For Each dir As System.IO.DirectoryInfo In subDirSkins
-                skinName = dir.ToString
+                skinName = dir.Name
                 ' Skins listed in DeleteSkin are left out of both the skin list and the pin-skin
                 ' menu.
                 If cus.DeleteSkin.Contains(skinName) = False Then
