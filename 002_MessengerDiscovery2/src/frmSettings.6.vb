@@ -165,8 +165,14 @@ Partial Public Class frmSettings
         If OpenFileDialog.ShowDialog = DialogResult.OK Then
             Try
                 UserSettings.LoadFromFile(OpenFileDialog.FileName)
-                ' Controls are reloaded only if LoadFromFile did not throw.
+                ' Controls are reloaded only if LoadFromFile did not throw. The alert lists take
+                ' their checks in LoadUILanguage, the contact lists theirs once loaded.
+                Me.LoadUILanguage()
                 Me.LoadSettings()
+                If Not Me.PinnedContacts.AsyncLoading AndAlso Not Me.AlertFilter.AsyncLoading Then
+                    Me.PinnedContacts.CheckFromArrayList(CurrentUser.Settings.PinnedContactList)
+                    Me.AlertFilter.CheckFromArrayList(CurrentUser.Settings.AlertFilter)
+                End If
             Catch ex As Exception
                 Throw ex
             End Try
