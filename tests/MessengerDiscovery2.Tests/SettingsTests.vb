@@ -99,6 +99,18 @@ Public Class SettingsTests
             Assert.True(CurrentUser.Settings.MDToday)
             Assert.False(CurrentUser.Settings.EventLogFile)
             Assert.True(MessengerDiscovery2Core.Settings.values.ShowMDBar)
+            ' The purchase link reaches the desktop's opener (the stand-in in stubs/bin logs it).
+            Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+            While Not File.Exists(Path.Combine(root, "stubs/bin/xdg-open")) : root = Path.GetDirectoryName(root.TrimEnd("/"c)) : End While
+            Dim log As String = Path.Combine(Config, "xdg-open.log")
+            Environment.SetEnvironmentVariable("PATH", Path.Combine(root, "stubs/bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
+            Environment.SetEnvironmentVariable("MD_XDG_OPEN_LOG", log)
+            Helpers.OpenBuyUrl()
+            For i As Integer = 1 To 50
+                If File.Exists(log) Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.StartsWith("https://www.paypal.com/cgi-bin/webscr?cmd=_xclick", File.ReadAllText(log))
         Finally
             f.Close()
             MessengerDiscovery2Core.Settings.values.MDTrayMenu = True
