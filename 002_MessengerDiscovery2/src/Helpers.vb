@@ -204,7 +204,8 @@ Public Class Helpers
             ' callers get no error.
             Process.Start(URL)
         Catch ex As Exception
-            ' Mono's shell call finds no handler for a URL or folder; the desktop's opener takes it.
+            ' Mono's shell execute finds the desktop's opener on the PATH but does not run it, so
+            ' it is run here.
             Try
                 Process.Start("xdg-open", """" & URL & """")
             Catch
