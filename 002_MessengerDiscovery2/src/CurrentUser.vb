@@ -5,7 +5,7 @@
 Public NotInheritable Class CurrentUser
     Inherits Contact
 
-    Public Shared Settings As CurrentUserSettings
+    Public Shared Settings As CurrentUserSettings = UserSettings.Values
     Public Shared FriendlyName As String
     Public Shared MSNObj As String
     Public Shared ReadOnly AsContact As New Contact

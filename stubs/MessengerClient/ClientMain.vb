@@ -231,15 +231,8 @@ Module ClientMain
 
     Private Sub Receive(ByVal c As LineConnection)
         Do
-            Dim line As String = c.ReadLine()
-            If line Is Nothing Then Exit Do
-            If line = "" Then Continue Do
-            Dim payload() As Byte = Nothing
-            Dim length As Integer = LineConnection.PayloadLength(line)
-            If length >= 0 Then
-                payload = c.ReadPayload(length)
-                If payload Is Nothing Then Exit Do
-            End If
+            Dim line As String = Nothing, payload() As Byte = Nothing
+            If Not c.ReadCommand(line, payload) Then Exit Do
             Say("<< " & line)
             If payload IsNot Nothing AndAlso payload.Length > 0 Then SayPayload("<< ", payload)
             SyncLock Gate

@@ -48,6 +48,21 @@ Public Class LineConnection
     End Function
 
     ''' <summary>Reads exactly length bytes, or Nothing if the stream ends first.</summary>
+    ''' <summary>Reads the next non-empty line and, for a payload command, its bytes. False at the end.</summary>
+    Public Function ReadCommand(ByRef line As String, ByRef payload() As Byte) As Boolean
+        Do
+            line = ReadLine()
+            If line Is Nothing Then Return False
+        Loop While line = ""
+        payload = Nothing
+        Dim length As Integer = PayloadLength(line)
+        If length >= 0 Then
+            payload = ReadPayload(length)
+            If payload Is Nothing Then Return False
+        End If
+        Return True
+    End Function
+
     Public Function ReadPayload(ByVal length As Integer) As Byte()
         Dim buffer(length - 1) As Byte
         Dim done As Integer = 0

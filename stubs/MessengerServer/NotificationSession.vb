@@ -35,15 +35,8 @@ Public Class NotificationSession
 
     Public Sub Run()
         Do
-            Dim line As String = Conn.ReadLine()
-            If line Is Nothing Then Exit Do
-            If line = "" Then Continue Do
-            Dim payload() As Byte = Nothing
-            Dim length As Integer = LineConnection.PayloadLength(line)
-            If length >= 0 Then
-                payload = Conn.ReadPayload(length)
-                If payload Is Nothing Then Exit Do
-            End If
+            Dim line As String = Nothing, payload() As Byte = Nothing
+            If Not Conn.ReadCommand(line, payload) Then Exit Do
             Log("[NS " & Email & "] << " & line)
             If payload IsNot Nothing AndAlso payload.Length > 0 Then Log("[NS " & Email & "] <<   " & Encoding.UTF8.GetString(payload).Replace(vbCrLf, vbCrLf & "    "))
             Dim keep As Boolean

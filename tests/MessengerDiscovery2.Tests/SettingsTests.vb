@@ -104,7 +104,7 @@ Public Class SettingsTests
             While Not File.Exists(Path.Combine(root, "stubs/bin/xdg-open")) : root = Path.GetDirectoryName(root.TrimEnd("/"c)) : End While
             Dim log As String = Path.Combine(Config, "xdg-open.log")
             Environment.SetEnvironmentVariable("PATH", Path.Combine(root, "stubs/bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
-            Environment.SetEnvironmentVariable("MD_XDG_OPEN_LOG", log)
+            Environment.SetEnvironmentVariable("XDG_OPEN_LOG", log)
             Helpers.OpenBuyUrl()
             For i As Integer = 1 To 50
                 If File.Exists(log) Then Exit For

@@ -1,42 +1,34 @@
-Imports System.Collections.Specialized
 Imports System.Configuration
 Imports System.IO
 Imports System.Linq
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>The URL check, the update check and the Today window (issue 10).</summary>
 Public Class UrlCheckUpdateTests
-    ''' <summary>Serves one fixed answer on a free loopback port and returns its address.</summary>
-    Private Shared Function Serve(ByVal body As String) As String
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim url As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
-        probe.Stop()
-        Dim http As New HttpListener
-        http.Prefixes.Add(url)
+    Private Shared http As HttpListener
+
+    ''' <summary>Serves one fixed answer at the URL check address of the test settings.</summary>
+    Private Shared Sub Serve(ByVal body As String)
+        If http IsNot Nothing Then http.Close()
+        http = New HttpListener
+        http.Prefixes.Add(ConfigurationManager.AppSettings("URLCheckUrl"))
         http.Start()
+        Dim listener As HttpListener = http
         Dim t As New Thread(Sub()
-                                Do
-                                    Dim c As HttpListenerContext = http.GetContext()
-                                    Dim data() As Byte = Encoding.UTF8.GetBytes(body)
-                                    c.Response.OutputStream.Write(data, 0, data.Length)
-                                    c.Response.Close()
-                                Loop
+                                Try
+                                    Do
+                                        Dim c As HttpListenerContext = listener.GetContext()
+                                        Dim data() As Byte = Encoding.UTF8.GetBytes(body)
+                                        c.Response.OutputStream.Write(data, 0, data.Length)
+                                        c.Response.Close()
+                                    Loop
+                                Catch
+                                End Try
                             End Sub)
         t.IsBackground = True
         t.Start()
-        Return url
-    End Function
-
-    ''' <summary>Points a setting at an address (the settings collection is read-only at run time).</summary>
-    Private Shared Sub SetSetting(ByVal key As String, ByVal value As String)
-        Dim coll As NameValueCollection = ConfigurationManager.AppSettings
-        GetType(NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(coll, False)
-        coll.Set(key, value)
     End Sub
 
     ''' <summary>Puts the xdg-open stand-in first on the PATH and returns its fresh log file.</summary>
@@ -61,7 +53,7 @@ Public Class UrlCheckUpdateTests
     End Function
 
     Private Shared Function Check(ByVal answer As String, ByVal url As String) As frmURLCheck
-        SetSetting("URLCheckUrl", Serve(answer))
+        Serve(answer)
         Dim checker As New frmURLCheck(TestHost.Main())
         checker.strURL = url
         checker.Check()
