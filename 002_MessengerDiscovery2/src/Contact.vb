@@ -37,8 +37,9 @@ Public Class Contact
     Public CurrentMediaAlbum As String
     Public SentMessageCount As Integer
     Public ReceivedMessageCount As Integer
-    Public PinX As Integer
-    Public PinY As Integer
+    ' -1, -1: no place saved yet (PinnedContacts.Load then picks one).
+    Public PinX As Integer = -1
+    Public PinY As Integer = -1
     Public Skin As String = "Default"
     Public UnblockDateTime As Date
     <XmlIgnore()> Public PreviousFriendlyName As String

@@ -136,7 +136,7 @@ Public Class frmEventLog
             ' See if this is the same column.
             If new_sorting_column.Equals(m_SortingColumn) Then
                 ' Same column. Switch the sort order.
-                If m_SortingColumn.Tag.StartsWith("<") Then
+                If m_SortingColumn.Tag.StartsWith(">") Then
                     sort_order = SortOrder.Descending
                 Else
                     sort_order = SortOrder.Ascending
