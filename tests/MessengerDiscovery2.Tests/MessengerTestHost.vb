@@ -14,42 +14,19 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Module MessengerTestHost
     Private ReadOnly Lock As New Object
-    Private UiThread As Thread
+    Private Started As Boolean
     Private BridgeEnd As MDStreamReader
 
     Public Function UiMain() As MDMain
         SyncLock Lock
-            If UiThread Is Nothing Then
-                MessengerDiscovery2Core.Settings.values.BridgePort = 0
-                Dim ready As New ManualResetEvent(False)
-                UiThread = New Thread(Sub()
-                                          Dim m As New MDMain
-                                          m.Alerts = New Alerts
-                                          m.PinnedContacts = New PinnedContacts
-                                          frmEventLog.Instance = Nothing
-                                          Dim log As New frmEventLog
-                                          Dim h As IntPtr = m.Handle, h2 As IntPtr = log.Handle
-                                          If CurrentUser.Settings Is Nothing Then Dim s As New CurrentUserSettings
-                                          Language.Refreshlanguage() ' as MDMain's Load does: it relabels the windows
-                                          ready.Set()
-                                          Application.Run()
-                                      End Sub)
-                UiThread.SetApartmentState(ApartmentState.STA)
-                UiThread.IsBackground = True
-                UiThread.Start()
-                ready.WaitOne()
+            If Not Started Then
+                TestHost.Main()
+                OnUi(Sub() Language.Refreshlanguage()) ' as MDMain's Load does: it relabels the windows
+                Started = True
             End If
         End SyncLock
         Return MDMain.Instance
     End Function
-
-    Public Function OnUi(Of T)(ByVal f As Func(Of T)) As T
-        Return CType(MDMain.Instance.Invoke(f), T)
-    End Function
-
-    Public Sub OnUi(ByVal a As Action)
-        MDMain.Instance.Invoke(a)
-    End Sub
 
     ''' <summary>The event log's rows as "email: event", once what was queued for it has run.</summary>
     Public Function Rows() As List(Of String)

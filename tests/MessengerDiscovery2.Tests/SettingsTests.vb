@@ -20,6 +20,11 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub TrayOpensThePageAndApplySavesToTheFileAndRegistryAndCancelDiscards()
+        TestHost.Main()
+        OnUi(AddressOf TrayOpensThePageAndApplySavesToTheFileAndRegistryAndCancelDiscardsOnUi)
+    End Sub
+
+    Private Sub TrayOpensThePageAndApplySavesToTheFileAndRegistryAndCancelDiscardsOnUi()
         Dim m As MDMain = SignIn()
         m.AccountSettingsToolStripMenuItem.PerformClick()
         Dim f As frmSettings = m.CurrentSettingsWindow
@@ -60,6 +65,11 @@ Public Class SettingsTests
     ''' <summary>Each page's load and save are a pair: what the user has comes back unchanged.</summary>
     <Fact>
     Public Sub EverySettingTheWindowShowsIsSavedBackUnchanged()
+        TestHost.Main()
+        OnUi(AddressOf EverySettingTheWindowShowsIsSavedBackUnchangedOnUi)
+    End Sub
+
+    Private Sub EverySettingTheWindowShowsIsSavedBackUnchangedOnUi()
         SignIn()
         Dim cus As CurrentUserSettings = CurrentUser.Settings
         ' The messenger fixes move to the registry or the bridge's settings on load.
@@ -85,6 +95,11 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub PurchaseCheckAndBarAndLogFileRulesHoldOnSave()
+        TestHost.Main()
+        OnUi(AddressOf PurchaseCheckAndBarAndLogFileRulesHoldOnSaveOnUi)
+    End Sub
+
+    Private Sub PurchaseCheckAndBarAndLogFileRulesHoldOnSaveOnUi()
         SignIn()
         CurrentUser.Settings.MDToday = False
         CurrentUser.Settings.EventLogFile = True
@@ -120,6 +135,11 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub LanguagesOfVersionTwoAreListedAndTheChosenOneRelabelsTheTray()
+        TestHost.Main()
+        OnUi(AddressOf LanguagesOfVersionTwoAreListedAndTheChosenOneRelabelsTheTrayOnUi)
+    End Sub
+
+    Private Sub LanguagesOfVersionTwoAreListedAndTheChosenOneRelabelsTheTrayOnUi()
         Dim m As MDMain = SignIn()
         Dim dir As String = Path.Combine(MDMain.DataPath, "Languages")
         File.WriteAllText(Path.Combine(dir, "Testish.ini"), "[Info]" & vbCrLf & "CurrentVersion=2" & vbCrLf & "[Menu]" & vbCrLf & "Settings=Einstellungen" & vbCrLf)
@@ -145,6 +165,11 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub ExportedSettingsImportBackAndAQueuedSkinGoesAtTheNextSignIn()
+        TestHost.Main()
+        OnUi(AddressOf ExportedSettingsImportBackAndAQueuedSkinGoesAtTheNextSignInOnUi)
+    End Sub
+
+    Private Sub ExportedSettingsImportBackAndAQueuedSkinGoesAtTheNextSignInOnUi()
         Dim m As MDMain = SignIn()
         Dim export As String = Path.Combine(Config, "export.mdus")
         CurrentUser.Settings.ChatName = "Exported"

@@ -8,12 +8,13 @@ Public Module TestHost
 
     Public Function Main() As MDMain
         SyncLock Lock
+            MessengerDiscovery2Core.Settings.values.BridgePort = 0
             If MDMain.Instance Is Nothing Then OnUi(Sub()
                                                         Dim m As New MDMain
                                                         m.Alerts = New Alerts
                                                         m.PinnedContacts = New PinnedContacts
                                                         Dim log As New frmEventLog
-                                                        Dim h As IntPtr = m.Handle
+                                                        Dim h As IntPtr = m.Handle, h2 As IntPtr = log.Handle
                                                     End Sub)
             If CurrentUser.Settings Is Nothing Then Dim s As New CurrentUserSettings
             Return MDMain.Instance

@@ -44,6 +44,12 @@ Public Module UiThread
         If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
 
+    Public Function OnUi(Of T)(ByVal f As Func(Of T)) As T
+        Dim result As T
+        OnUi(Sub() result = f())
+        Return result
+    End Function
+
     ''' <summary>Lets the UI thread handle its messages (timers, queued calls) for a while.</summary>
     Public Sub Pump(ByVal milliseconds As Integer)
         Dim until As Date = Now.AddMilliseconds(milliseconds)

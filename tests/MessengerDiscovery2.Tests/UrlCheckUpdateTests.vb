@@ -62,6 +62,11 @@ Public Class UrlCheckUpdateTests
 
     <Fact>
     Public Sub ListedUrlWarnsWithMoreInformationAndCleanOrUnverifiedOpens()
+        TestHost.Main()
+        OnUi(Sub() CheckListedCleanAndUnverified())
+    End Sub
+
+    Private Shared Sub CheckListedCleanAndUnverified()
         Dim log As String = OpenLog()
         Check("<response><in_database>true</in_database><verified>true</verified><phish_detail_page>http://x/detail</phish_detail_page></response>", "http://evil.example/")
         Dim warning As frmURLCheckPositive = Nothing
@@ -90,9 +95,11 @@ Public Class UrlCheckUpdateTests
     <Fact>
     Public Sub TodayWindowOpensAndCloseMDTodayClosesIt()
         Dim m As MDMain = TestHost.Main()
-        m.ShowMDToday()
-        Assert.True(m.MDTodayWindow.Visible)
-        m.CloseMDToday()
-        Assert.True(m.MDTodayWindow.IsDisposed)
+        OnUi(Sub()
+                 m.ShowMDToday()
+                 Assert.True(m.MDTodayWindow.Visible)
+                 m.CloseMDToday()
+                 Assert.True(m.MDTodayWindow.IsDisposed)
+             End Sub)
     End Sub
 End Class
