@@ -13,7 +13,7 @@ Public Class UrlCheckUpdateTests
     Private Shared Sub Serve(ByVal body As String)
         If http IsNot Nothing Then http.Close()
         http = New HttpListener
-        http.Prefixes.Add(ConfigurationManager.AppSettings("URLCheckUrl"))
+        http.Prefixes.Add("http://127.0.0.1:38271/") ' the URL check address in this project's app.config
         http.Start()
         Dim listener As HttpListener = http
         Dim t As New Thread(Sub()
