@@ -180,4 +180,32 @@ ByVal intCategory As Integer, ByVal intSubCategory As Integer)
     Private Sub MDMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         TrayMenu.Visible = False
     End Sub
+
+    ''' <summary>The Facebook bar, made at start while the bar setting is on; the messenger window sets its height.</summary>
+    Private Sub MDMain_CreateFacebookBar(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        If Not MessengerDiscovery2Core.Settings.values.ShowMDBar Then Exit Sub
+        FBWindow = New FacebookWindow
+        FBWindow.StartPosition = FormStartPosition.Manual
+        FBWindow.Location = New Point(0, 0)
+        FBWindow.Height = 35
+        AddHandler MessengerDiscovery2Core.SharedValues.MDBarHeightChanged, AddressOf MDBarHeightChanged
+        FBWindow.Show()
+    End Sub
+
+    Private Sub MDBarHeightChanged(ByVal Height As Integer)
+        If FBWindow Is Nothing OrElse FBWindow.IsDisposed Then Exit Sub
+        If FBWindow.InvokeRequired Then FBWindow.BeginInvoke(New Action(Of Integer)(AddressOf MDBarHeightChanged), Height) : Exit Sub
+        FBWindow.Height = Height
+    End Sub
+
+    ''' <summary>Signs in to Facebook, or signs out (or cancels a sign-in under way).</summary>
+    Private Sub SignInOutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SignInOutToolStripMenuItem.Click
+        If FBWindow Is Nothing Then Exit Sub
+        If FBWindow.FBChat Is Nothing Then
+            FBWindow.FBChatSignIn()
+        Else
+            FBWindow.HasClickedSignOut = True
+            FBWindow.FBChatSignOut()
+        End If
+    End Sub
 End Class

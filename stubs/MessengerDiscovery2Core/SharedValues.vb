@@ -11,8 +11,12 @@ Namespace MessengerDiscovery2Core
             End Get
         End Property
 
+        ''' <summary>The messenger window gives the bar the height the program asks for.</summary>
+        Public Shared Event MDBarHeightChanged(ByVal Height As Integer)
+
         Public Shared Sub SetMDBarHeight(ByVal Height As Integer)
             MDBarHeight = Height
+            RaiseEvent MDBarHeightChanged(Height)
         End Sub
 
         Public Shared Sub UpdateMDBar()
