@@ -787,7 +787,7 @@ namespace FacebookChat
                     int endIndex = resStr.IndexOf('\"', index);
                     if (endIndex >= 0)
                     {
-                        User.SetImage(resStr.Substring(index, endIndex - index));
+                        User.SetImage(FacebookHTTP.Url(resStr.Substring(index, endIndex - index)));
                     }
                     else
                     {

@@ -18,13 +18,13 @@ namespace FacebookChat
     {
         /// <summary>
         /// With the FacebookBaseUrl setting (e.g. http://127.0.0.1:8090), https://*.facebook.com
-        /// addresses go to that base instead, keeping their path and query.
+        /// (and picture *.fbcdn.net) addresses go to that base instead, keeping their path and query.
         /// </summary>
         internal static string Url(string URL)
         {
             string baseUrl = ConfigurationManager.AppSettings["FacebookBaseUrl"];
             if (string.IsNullOrEmpty(baseUrl)) return URL;
-            return Regex.Replace(URL, @"^https?://[^/]*facebook\.com", baseUrl.TrimEnd('/'));
+            return Regex.Replace(URL, @"^https?://[^/]*(facebook\.com|fbcdn\.net)", baseUrl.TrimEnd('/'));
         }
 
         internal static HttpWebRequest Request(string URL)

@@ -110,8 +110,8 @@ namespace WebServices
                         Program.Reply(c, string.Format("<html><head><script>Env={{user:{0},fb_dtsg:\"dt{0}\",channel:\"channel01\"}};</script></head><body><form><input type=\"hidden\" id=\"post_form_id\" name=\"post_form_id\" value=\"pf{0}\" autocomplete=\"off\" /></form></body></html>", me.ID));
                         break;
                     case "/profile.php":
-                        Program.Reply(c, string.Format("<html><body><div class=\"profile_name\"><strong>{0}</strong></div>{1}</body></html>", HttpUtility.HtmlEncode(me.Name),
-                            me.Status == null ? "" : string.Format("<div class=\"status\">{0} <small>{1}</small></div>", HttpUtility.HtmlEncode(me.Status), me.StatusOn)));
+                        Program.Reply(c, string.Format("<html><body><img src=\"http://profile.ak.fbcdn.net/pics/{2}_q.jpg\" /><div class=\"profile_name\"><strong>{0}</strong></div>{1}</body></html>", HttpUtility.HtmlEncode(me.Name),
+                            me.Status == null ? "" : string.Format("<div class=\"status\">{0} <small>{1}</small></div>", HttpUtility.HtmlEncode(me.Status), me.StatusOn), me.ID));
                         break;
                     case "/ajax/chat/settings.php":
                         me.Visible = form["visibility"] == "true";
