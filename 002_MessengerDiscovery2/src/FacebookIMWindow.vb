@@ -120,7 +120,9 @@ Public Class FacebookIMWindow
         Input.BorderStyle = BorderStyle.None
 
         'Load Form Position
-        If CurrentUser.Settings IsNot Nothing Then
+        ' No size is stored before the first chat window closes; the designer's size stays then
+        ' (Mono does not raise an empty size to MinimumSize).
+        If CurrentUser.Settings IsNot Nothing AndAlso Not CurrentUser.Settings.FacebookChatWindowSize.IsEmpty Then
             ' Setting Size raises Resize, which lays the window out again for the stored size.
             Size = CurrentUser.Settings.FacebookChatWindowSize
             ' Only the bottom edge is checked, against the primary screen's working area, and the
