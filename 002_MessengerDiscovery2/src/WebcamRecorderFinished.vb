@@ -30,7 +30,7 @@ Public Class WebcamRecorderFinished
     End Sub
 
     Private Sub lnkFolder_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lnkFolder.LinkClicked
-        Helpers.OpenURL(IO.Path.GetDirectoryName(strPath))
+        Helpers.OpenURL(IO.Path.GetDirectoryName(strPath.Replace("\", "/")))
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnClose.Click
