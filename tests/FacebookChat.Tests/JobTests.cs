@@ -66,7 +66,7 @@ namespace FacebookChat.Tests
             bob.Do("send 100001 bye");
             Assert.True(s.Until(a => a.OpenWindows.Contains(100002)));
             alice.Do("close 100002");
-            Assert.True(s.Until(a => !a.OpenWindows.Contains(100002)));
+            Assert.True(s.Until(a => !a.OpenWindows.Contains(100002)), alice.ToString());
         }
 
         [Fact]

@@ -81,6 +81,7 @@ namespace FacebookChat.Tests
                 string[] w = line.Split(new[] { ' ' }, 3);
                 long id = w.Length > 1 ? long.Parse(w[1]) : 0;
                 FacebookContact to = c.Contacts[id] ?? new FacebookContact(id);
+                Console.WriteLine("cmd " + line);
                 switch (w[0])
                 {
                     case "send": var m = new SendMessage(to, w[2]); Console.WriteLine("sending " + m.ID); c.Messages.Send(m); break;
