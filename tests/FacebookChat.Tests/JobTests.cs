@@ -55,6 +55,7 @@ namespace FacebookChat.Tests
         public void AcknowledgeMarksMessagesRead()
         {
             bob.Do("send 100001 read me");
+            Assert.True(alice.Wait("received Bob Jones read me"));
             Assert.True(s.Until(a => a.Unread.ContainsKey(100002)));
             alice.Do("ack 100002");
             Assert.True(s.Until(a => !a.Unread.ContainsKey(100002)));
@@ -64,6 +65,7 @@ namespace FacebookChat.Tests
         public void CloseWindowEndsTheConversation()
         {
             bob.Do("send 100001 bye");
+            Assert.True(alice.Wait("received Bob Jones bye"));
             Assert.True(s.Until(a => a.OpenWindows.Contains(100002)));
             alice.Do("close 100002");
             Assert.True(s.Until(a => !a.OpenWindows.Contains(100002)), alice.ToString());
