@@ -52,6 +52,8 @@ Public Class MDMain
         Dim AcceptThread As New Thread(AddressOf AcceptClients)
         AcceptThread.IsBackground = True
         AcceptThread.Start()
+        StartUpdateCheck()
+        CreateFacebookBar()
     End Sub
 
     Private Sub MDMain_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
@@ -154,7 +156,7 @@ ByVal intCategory As Integer, ByVal intSubCategory As Integer)
         Helpers.OpenURL(ConfigurationManager.AppSettings("ForumsUrl"))
     End Sub
 
-    Private Sub MDMain_CheckForUpdate(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub StartUpdateCheck()
         Dim UpdateThread As New Thread(AddressOf CheckForUpdate)
         UpdateThread.IsBackground = True
         UpdateThread.Start()
@@ -196,7 +198,7 @@ ByVal intCategory As Integer, ByVal intSubCategory As Integer)
     End Sub
 
     ''' <summary>The Facebook bar, made at start while the bar setting is on; the messenger window sets its height.</summary>
-    Private Sub MDMain_CreateFacebookBar(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub CreateFacebookBar()
         If Not MessengerDiscovery2Core.Settings.values.ShowMDBar Then Exit Sub
         FBWindow = New FacebookWindow
         FBWindow.StartPosition = FormStartPosition.Manual

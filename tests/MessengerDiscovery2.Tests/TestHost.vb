@@ -16,7 +16,6 @@ Public Module TestHost
                                                         Dim log As New frmEventLog
                                                         Dim h As IntPtr = m.Handle, h2 As IntPtr = log.Handle
                                                     End Sub)
-            If CurrentUser.Settings Is Nothing Then Dim s As New CurrentUserSettings
             Return MDMain.Instance
         End SyncLock
     End Function
