@@ -60,12 +60,17 @@ Public Class MDMain
         Hide()
     End Sub
 
-    ''' <summary>Each client gets its own connection to where CacheIP and CachePort point now.</summary>
+    ''' <summary>
+    ''' Each client gets its own connection to where CacheIP and CachePort point now. A redirect holds
+    ''' for the one connection it announces; the next (a sign-in) goes to the server in the settings.
+    ''' </summary>
     Private Sub AcceptClients()
         Do
             Try
                 Dim Client As TcpClient = Listener.AcceptTcpClient()
                 Dim Server As New TcpClient(CacheIP, CachePort)
+                CacheIP = ConfigurationManager.AppSettings("ServerHost")
+                CachePort = CInt(ConfigurationManager.AppSettings("ServerPort"))
                 Dim Connection As New WLMConnection(Client, Server)
                 Connection.StartTransferTheads()
             Catch ex As Exception

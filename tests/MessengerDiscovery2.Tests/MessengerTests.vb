@@ -1,5 +1,8 @@
 Imports System.Windows.Forms
+Imports System.Configuration
+Imports System.Net
 Imports System.Net.Sockets
+Imports System.Reflection
 
 ''' <summary>The messenger side through the relay: presence, conversations, messages, own status, blocking.</summary>
 <Collection("Messenger")>
@@ -39,6 +42,28 @@ Public Class MessengerTests
         Assert.Equal("XFR 6 XX 10.1.2.3:1870", ReadUntil(fromServer, "XFR"))
         SendPayload(client, "UUX 7", "<Data><PSM>é</PSM></Data>")
         Assert.Equal("UUX 7 " & Encoding.UTF8.GetByteCount("<Data><PSM>é</PSM></Data>") & vbCrLf & "<Data><PSM>é</PSM></Data>", ReadUntil(fromClient, "UUX"))
+    End Sub
+
+    ''' <summary>A redirect holds for the connection it announces; the next sign-in goes to the server in the settings.</summary>
+    <Fact>
+    Public Sub ARedirectHoldsForOneConnection()
+        Dim m As MDMain = Main()
+        Dim redirect As New TcpListener(IPAddress.Loopback, 0), server As New TcpListener(IPAddress.Loopback, CInt(ConfigurationManager.AppSettings("ServerPort")))
+        redirect.Start()
+        server.Start()
+        Dim discovery As New TcpListener(IPAddress.Loopback, 0)
+        discovery.Start()
+        GetType(MDMain).GetField("Listener", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(m, discovery)
+        Dim accept As New Threading.Thread(Sub() GetType(MDMain).GetMethod("AcceptClients", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(m, Nothing))
+        accept.IsBackground = True
+        accept.Start()
+        m.CacheIP = "127.0.0.1"
+        m.CachePort = CType(redirect.LocalEndpoint, IPEndPoint).Port
+        Dim port As Integer = CType(discovery.LocalEndpoint, IPEndPoint).Port
+        Dim switchboard As New TcpClient("127.0.0.1", port)
+        Assert.True(redirect.AcceptTcpClientAsync().Wait(5000))
+        Dim signIn As New TcpClient("127.0.0.1", port)
+        Assert.True(server.AcceptTcpClientAsync().Wait(5000))
     End Sub
 
     <Fact>
