@@ -21,10 +21,9 @@ Public Class ContactListView
         Me.SmallImageList = MDMain.Instance.lstStatusIcons
 
         Me.Parent = _parent
-        ' Reading Handle forces the parent's native window and then the list's own to be created
+        ' Reading Handle forces the parents' native windows and then the list's own to be created
         ' here, before any items are added.
-        Dim x As IntPtr = Me.Parent.Handle
-        x = Me.Handle
+        CreateHandles(Me)
 
         Me.HideSelection = False
         Me.HeaderStyle = ColumnHeaderStyle.Nonclickable
@@ -55,6 +54,14 @@ Public Class ContactListView
 
         Dim f As Form = CType(P, Form)
         AddHandler f.FormClosed, AddressOf FormClosed
+    End Sub
+    ''' <summary>
+    ''' From the form down: Mono puts a native window inside its parent's only when the parent
+    ''' already has one, where Windows creates the parent's first.
+    ''' </summary>
+    Private Shared Sub CreateHandles(ByVal c As Control)
+        If c.Parent IsNot Nothing Then CreateHandles(c.Parent)
+        Dim x As IntPtr = c.Handle
     End Sub
 #Region "Async"
     Private [Async] As New Timer

@@ -192,4 +192,20 @@ Public Class SettingsTests
         Assert.False(Directory.Exists(m.Alerts.AlertSkinsPath & "Blue"))
         Assert.Empty(CurrentUser.Settings.DeleteSkin)
     End Sub
+
+    ''' <summary>The contact lists make their pages' windows inside the form's: Mono draws no others.</summary>
+    <Fact>
+    Public Sub TheContactListsPagesHaveTheirParentsWindows()
+        TestHost.Main()
+        OnUi(Sub()
+                 Dim f As New frmSettings
+                 For Each c As Control In {f.TabPage9, f.TabPage8}
+                     While c.Parent IsNot Nothing
+                         Assert.True(c.Parent.IsHandleCreated, c.Parent.Name)
+                         c = c.Parent
+                     End While
+                 Next
+                 f.Close()
+             End Sub)
+    End Sub
 End Class
