@@ -9,11 +9,11 @@ Imports System.Windows.Forms
 Public Class UrlCheckUpdateTests
     Private Shared http As HttpListener
 
-    ''' <summary>Serves one fixed answer at the URL check address of the test settings.</summary>
-    Private Shared Sub Serve(ByVal body As String)
+    ''' <summary>Serves one fixed answer at an address (the URL check's by default) of this project's app.config.</summary>
+    Private Shared Sub Serve(ByVal body As String, Optional ByVal key As String = "URLCheckUrl")
         If http IsNot Nothing Then http.Close()
         http = New HttpListener
-        http.Prefixes.Add("http://127.0.0.1:38271/") ' the URL check address in this project's app.config
+        http.Prefixes.Add(ConfigurationManager.AppSettings(key))
         http.Start()
         Dim listener As HttpListener = http
         Dim t As New Thread(Sub()
@@ -90,6 +90,24 @@ Public Class UrlCheckUpdateTests
         Assert.True(MDMain.IsNewer(New Update With {.VersionBuild = build + 1}))
         Assert.False(MDMain.IsNewer(New Update With {.VersionBuild = build}))
         Assert.False(MDMain.IsNewer(New Update With {.VersionBuild = build - 1}))
+    End Sub
+
+    <Fact>
+    Public Sub StartUpCheckShowsANewerUpdateWhoseLinksOpen()
+        Dim m As MDMain = TestHost.Main()
+        Dim log As String = OpenLog()
+        Serve("<Update><VersionBuild>" & GetType(MDMain).Assembly.GetName().Version.Build + 1 & "</VersionBuild><DownloadURL>http://dl.example/md.zip</DownloadURL><WhatsNewURL>http://dl.example/new</WhatsNewURL></Update>", "UpdateUrl")
+        m.CheckForUpdate() ' what the start-up thread runs
+        OnUi(Sub()
+                 Dim f As frmUpdate = Application.OpenForms.OfType(Of frmUpdate).Single()
+                 Assert.True(f.Button2.Enabled) ' "Later" is offered: not forced
+                 f.GetType().GetMethod("Label2_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.Label2, EventArgs.Empty})
+                 Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length = 1))
+                 f.Button1.PerformClick()
+                 Assert.True(f.IsDisposed)
+                 Assert.True(WaitFor(Function() File.ReadAllLines(log).Length = 2))
+                 Assert.Equal({"http://dl.example/new", "http://dl.example/md.zip"}, File.ReadAllLines(log))
+             End Sub)
     End Sub
 
     <Fact>
