@@ -88,7 +88,7 @@ Public Class MessengerTests
             MessengerEvents.RaiseSignOut()
             Assert.Equal(0, m.SignInOfflineInterval)
         Finally
-            IO.Directory.Delete(IO.Path.GetDirectoryName(UserSettings.Path), True)
+            IO.Directory.Delete(IO.Path.GetDirectoryName(UserSettings.Path.Replace("\", "/")), True)
         End Try
     End Sub
 
