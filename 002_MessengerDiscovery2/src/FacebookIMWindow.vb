@@ -870,7 +870,7 @@ Public Class FacebookIMWindow
             ' give an empty word, which appends nothing, so the spacing is kept.
             SingleWords = Message.MessageText.Split(CChar(" "))
             If CurrentUser.Settings IsNot Nothing Then
-                Settings = CurrentUser.Settings.FacebookEmoticons
+                Settings = CurrentUser.Settings.FacebookEmoticons And History.ShowsImages
             End If
 
             For wordIndex As Integer = 0 To UBound(SingleWords)

@@ -8,8 +8,19 @@ Namespace Global.MyExtRichTextBox
 
         Private UpdateCount As Integer
 
+        ''' <summary>
+        ''' False under Mono, whose RTF reader puts a picture as the letter "I" at the start of the line
+        ''' and breaks the line after it: there InsertImage leaves the text as it is.
+        ''' </summary>
+        Public ReadOnly Property ShowsImages As Boolean
+            Get
+                Return Type.GetType("Mono.Runtime") Is Nothing
+            End Get
+        End Property
+
         ''' <summary>Replaces the selection with the image, as a PNG picture in RTF.</summary>
         Public Sub InsertImage(ByVal image As System.Drawing.Image)
+            If Not ShowsImages Then Exit Sub
             Dim hex As New System.Text.StringBuilder
             Using stream As New System.IO.MemoryStream
                 image.Save(stream, System.Drawing.Imaging.ImageFormat.Png)

@@ -41,7 +41,8 @@ Public Class FacebookBarTests
     ''' <summary>
     ''' A message typed here is shown once: its echo from the service is matched by ID and dropped,
     ''' while one sent from elsewhere is shown. Messages of one side share a header; *bold* and
-    ''' _underline_ lose their markers and are formatted, and an emoticon key becomes a picture.
+    ''' _underline_ lose their markers and are formatted; an emoticon key stays text where the box shows
+    ''' no pictures (Mono).
     ''' </summary>
     <Fact>
     Public Sub EchoMatchingAndMessageFormatting()
@@ -65,7 +66,7 @@ Public Class FacebookBarTests
         text = w.History.Text
         Assert.Equal(1, text.Split(New String() {"Dave ("}, StringSplitOptions.None).Length - 1)
         Assert.Contains("a bold word", text)
-        Assert.DoesNotContain(":)", text)
+        Assert.Contains("and under :)", text)
         w.History.Select(text.IndexOf("bold"), 4)
         Assert.True(w.History.SelectionFont.Bold)
         w.History.Select(text.IndexOf("under"), 5)
