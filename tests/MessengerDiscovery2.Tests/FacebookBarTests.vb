@@ -1,9 +1,10 @@
 Imports System.Reflection
+Imports FacebookChat.Tests
 Imports System.Windows.Forms
 Imports FacebookChat
 Imports FacebookChat.Messages
 
-''' <summary>The Facebook bar's list and chat window rules (issue 9).</summary>
+''' <summary>The Facebook bar and chat windows (issue 9): a whole job against the web stand-in, and the list and chat window rules.</summary>
 Public Class FacebookBarTests
     Private Shared Function [Call](ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
@@ -72,5 +73,59 @@ Public Class FacebookBarTests
         w.History.Select(text.IndexOf("under"), 5)
         Assert.True(w.History.SelectionFont.Underline)
         w.Dispose()
+    End Sub
+
+    Private Shared Function Until(ByVal done As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 250
+            If done() Then Return True
+            Threading.Thread.Sleep(100)
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Alice signs in from the bar's menu with the account in her settings and sees Bob online;
+    ''' double-clicking him opens a chat window, her message reaches him, his answer arrives with his
+    ''' alert, and signing out closes the window and shrinks the bar. Bob is a session in a child process.
+    ''' </summary>
+    <Fact>
+    Public Sub SignInChatAndSignOutThroughTheStandIn()
+        Dim m As MDMain = Main()
+        ' The stand-in on the port of FacebookBaseUrl in this project's app.config and in the peer's.
+        Dim web As Net.HttpListener = WebServices.Program.Start(18090, New WebServices.FacebookService({"alice@example.com:secret:Alice", "bob@example.com:pw:Bob"}))
+        Using bob As New Peer("bob@example.com", "pw")
+            CurrentUser.Settings.FBEmail = "alice@example.com"
+            CurrentUser.Settings.FBPassword = "secret"
+            CurrentUser.Settings.FBContactRefresh = 1
+            CurrentUser.Settings.FBSounds = 2
+            MessengerDiscovery2Core.Settings.values.ShowMDBar = True
+            m.Online = True ' signed in to the messenger
+            OnUi(Sub()
+                     [Call](m, "CreateFacebookBar")
+                     [Call](m, "SignInOutToolStripMenuItem_Click", m, EventArgs.Empty)
+                 End Sub)
+            Dim list As ListView = m.FBWindow.ContactListView
+            Assert.True(Until(Function() OnUi(Function() list.Items.Count = 1 AndAlso list.Items(0).Text = "Bob")), "Bob in the list")
+
+            Dim w As FacebookIMWindow = Nothing
+            OnUi(Sub()
+                     list.Items(0).Selected = True
+                     [Call](m.FBWindow, "ListView1_DoubleClick", list, EventArgs.Empty)
+                     w = m.FBWindow.IMWindows.Windows.Single()
+                     w.Input.Text = "hello bob"
+                     [Call](w, "Input_KeyDown", w.Input, New KeyEventArgs(Keys.Enter))
+                 End Sub)
+            Assert.True(bob.Wait("received Alice hello bob"), bob.ToString())
+            bob.Do("send " & m.FBChat.User.ID & " hi alice")
+            Assert.True(Until(Function() OnUi(Function() w.History.Text.Contains("hi alice"))), "Bob's answer in the window")
+            OnUi(Sub()
+                     Dim q As ArrayList = CType(GetType(Alerts).GetField("AlertQueue", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(m.Alerts), ArrayList)
+                     Assert.Equal("Sent you a message", CType(q(q.Count - 1), Alert).strEvent)
+                 End Sub)
+
+            OnUi(Sub() [Call](m, "SignInOutToolStripMenuItem_Click", m, EventArgs.Empty))
+            Assert.True(Until(Function() OnUi(Function() w.IsDisposed AndAlso m.FBWindow.Height = 35 AndAlso list.Items.Count = 0)), "signed out")
+        End Using
+        web.Stop()
     End Sub
 End Class

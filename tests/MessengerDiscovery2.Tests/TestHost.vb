@@ -9,6 +9,9 @@ Public Module TestHost
     Public Function Main() As MDMain
         SyncLock Lock
             MessengerDiscovery2Core.Settings.values.BridgePort = 0
+            ' Mono's HttpUtility otherwise takes its encoder from the web configuration, which takes
+            ' over the test host's configuration: appSettings would then read empty.
+            System.Web.Util.HttpEncoder.Current = New System.Web.Util.HttpEncoder
             If MDMain.Instance Is Nothing Then OnUi(Sub()
                                                         Dim m As New MDMain
                                                         m.Alerts = New Alerts
