@@ -46,6 +46,14 @@ Public Class AlertsTests
                  Assert.Equal(0, CType(q(1), Alert).iRegion)
                  Assert.Equal(1, second.iRegion)
              End Sub)
+        ' A click on an alert opens the conversation in the messenger.
+        OpenBridge()
+        OnUi(Sub() GetType(Alert).GetMethod("Alert_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(q(0), {Nothing, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)}))
+        Dim line As String
+        Do
+            line = BridgeLine()
+        Loop Until line.StartsWith("OPENIM")
+        Assert.Equal("OPENIM dave@example.com", line)
     End Sub
 
     <Fact>
