@@ -86,8 +86,7 @@ Public Class MDMain
         If SignInOfflineInterval = 0 Then WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_Online)
     End Sub
 
-    Public Sub ShowSettings(
-ByVal intCategory As Integer, ByVal intSubCategory As Integer)
+    Public Sub ShowSettings(ByVal intCategory As Integer, ByVal intSubCategory As Integer)
         If CurrentSettingsWindow Is Nothing OrElse CurrentSettingsWindow.IsDisposed Then CurrentSettingsWindow = New frmSettings
         CurrentSettingsWindow.ShowSettings(intCategory, intSubCategory)
         CurrentSettingsWindow.Show()
