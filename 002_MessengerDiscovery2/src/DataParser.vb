@@ -271,7 +271,7 @@ Public Class DataParser
             End If
           End If
           '->
-          If CurrentUser.Settings.ShowAsMobile Then
+          If CurrentUser.Settings.ShowAsMobile AndAlso strData IsNot Nothing Then
             Dim oldName As String
             If MDMain.Instance.MSNPVer = 18 Then
               oldName = strParams(3)

@@ -31,7 +31,7 @@ Public Class MDMain
     Public SignInOfflineInterval As Integer
 
     Private Listener As TcpListener
-    Private WithEvents tmrSignInOffline As New System.Windows.Forms.Timer With {.Interval = 60000, .Enabled = True}
+    Friend WithEvents tmrSignInOffline As New System.Windows.Forms.Timer With {.Interval = 60000, .Enabled = True}
 
     Public Sub New()
         InitializeComponent()
@@ -79,7 +79,7 @@ Public Class MDMain
         Loop
     End Sub
 
-    ''' <summary>Counts down the minutes of appearing offline after sign-in, then comes online.</summary>
+    ''' <summary>Counts down the minutes of appearing offline after sign-in (RaiseSignIn restarts it), then comes online.</summary>
     Private Sub tmrSignInOffline_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrSignInOffline.Tick
         If SignInOfflineInterval <= 0 Then Exit Sub
         SignInOfflineInterval -= 1

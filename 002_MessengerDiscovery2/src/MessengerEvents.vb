@@ -197,6 +197,12 @@ Public Class MessengerEvents
     Friend Shared Sub Event_MessageReceived(ByVal Connection As WLMConnection, ByVal Message As Message)
         If Message.Type = Message.ContentType.Text_Plain Then
             Dim From As Contact = ContactHandler.Find(Message.FromEmail, True)
+            ' The font of the last plain-text message received is kept on its sender.
+            From.FontName = Message.Font
+            From.FontEffect = Message.FontEffect
+            From.FontColor = Message.FontColor
+            From.FontPitch = Message.FontPitch
+            From.FontRightAlign = Message.FontRightAlign
             If CurrentUser.Settings.MessageFlood Then
                 SyncLock LastReceived
                     Dim Last As Date
@@ -354,6 +360,8 @@ Public Class MessengerEvents
             Dim Minutes() As Integer = {0, 1, 5, 10, 15, 30}
             If CurrentUser.Settings.SignInOffline > 0 AndAlso CurrentUser.Settings.SignInOffline <= UBound(Minutes) Then
                 MDMain.Instance.SignInOfflineInterval = Minutes(CurrentUser.Settings.SignInOffline)
+                MDMain.Instance.tmrSignInOffline.Stop()
+                MDMain.Instance.tmrSignInOffline.Start()
                 WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_InvisibleAppearingOffline)
             End If
 

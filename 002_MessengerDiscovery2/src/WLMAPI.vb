@@ -43,12 +43,12 @@ Public Class WLMAPI
     ''' Each call adds the handlers again, so calling this twice makes every handler run twice.
     ''' </summary>
     Friend Shared Sub HookEvents()
-        ' Uses LocalApplicationData\Temp\MessengerCache when it exists, otherwise
-        ' %TEMP%\MessengerCache without checking that folder.
+        ' Uses LocalApplicationData/Temp/MessengerCache when it exists, otherwise
+        ' %TEMP%/MessengerCache without checking that folder.
         _contactTileDirectory = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + _
-                                "\Temp\MessengerCache"
+                                "/Temp/MessengerCache"
         If Not Directory.Exists(_contactTileDirectory) _
-        Then _contactTileDirectory = Environment.GetEnvironmentVariable("TEMP") + "\MessengerCache"
+        Then _contactTileDirectory = Environment.GetEnvironmentVariable("TEMP") + "/MessengerCache"
 
         AddHandler MessengerAPI.Toasts.ToastClicked, New MessengerAPI.ToastClickedEventHandler(AddressOf ToastClickHandler)
         AddHandler MessengerAPI.Toasts.ToastOptionsClicked, _

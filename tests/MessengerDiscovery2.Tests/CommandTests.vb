@@ -81,6 +81,9 @@ Public Class CommandTests
     Public Sub WithMoreThanTwoMembersTheChooserPicksTheTarget()
         Open("bob@example.com", "carl@example.com")
         connection.Members.Insert(0, CurrentUser.AsContact)
+        ' carl's last message gives the font that imitating him sends.
+        SendPayload(server, "MSG carl@example.com Carl", TextMessage("hi"))
+        ReadUntil(fromServer, "MSG carl")
         Dim chosen As Task(Of Boolean) = Task.Run(Function() MessengerEvents.Raise_ParseCommand("imitate", "me", connection))
         Dim dialog As fContactChoose = Nothing
         For i As Integer = 1 To 50
@@ -95,7 +98,26 @@ Public Class CommandTests
                  dialog.DialogResult = DialogResult.OK
              End Sub)
         Assert.True(chosen.Result)
-        Assert.Contains("P4-Context: carl", ReadUntil(fromClient, "MSG"))
+        Dim sent As String = ReadUntil(fromClient, "MSG")
+        Assert.Contains("P4-Context: carl", sent)
+        Assert.Contains("X-MMS-IM-Format: FN=Arial; EF=B; CO=ff; PF=22", sent)
+    End Sub
+
+    <Fact>
+    Public Sub CopyDpSendsTheContactsCachedPictureToTheMessenger()
+        Open("bob@example.com")
+        Dim cache As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Temp", "MessengerCache")
+        IO.Directory.CreateDirectory(cache)
+        Using b As New Drawing.Bitmap(8, 8) : b.Save(IO.Path.Combine(cache, "pic2F1="), Drawing.Imaging.ImageFormat.Png) : End Using
+        WLMAPI.HookEvents() ' as the program's start does
+        ContactHandler.Find("bob@example.com", False).DisplayPictureFileName = "pic2F1="
+        OpenBridge()
+        Assert.Equal("PNG", Typed("!copydp"))
+        Dim line As String
+        Do
+            line = BridgeLine()
+        Loop Until line.StartsWith("DP ")
+        Assert.Equal("DP " & IO.Path.Combine(cache, "pic2F1="), line)
     End Sub
 
     <Fact>

@@ -85,8 +85,22 @@ Public Class MessengerTests
             ' The saved choice to appear offline after sign-in is read back at the next sign-in.
             MessengerEvents.RaiseSignIn()
             Assert.Equal(5, m.SignInOfflineInterval)
+            CurrentUser.Settings.SignInOffline = 1
             MessengerEvents.RaiseSignOut()
             Assert.Equal(0, m.SignInOfflineInterval)
+            ' The minutes count from the sign-in (here a "minute" of 2 s), not from the program's start.
+            OnUi(Sub()
+                     m.tmrSignInOffline.Interval = 2000
+                     m.tmrSignInOffline.Stop()
+                     m.tmrSignInOffline.Start()
+                 End Sub)
+            Threading.Thread.Sleep(1500)
+            MessengerEvents.RaiseSignIn()
+            Threading.Thread.Sleep(1000)
+            Assert.Equal(1, m.SignInOfflineInterval)
+            Threading.Thread.Sleep(1500)
+            Assert.Equal(0, m.SignInOfflineInterval)
+            MessengerEvents.RaiseSignOut()
         Finally
             IO.Directory.Delete(IO.Path.GetDirectoryName(UserSettings.Path.Replace("\", "/")), True)
         End Try
@@ -176,6 +190,15 @@ Public Class MessengerTests
         CurrentUser.Settings.ShowAsMobile = True
         Send(client, "CHG 5 NLN 48:0 0" & vbCrLf)
         Assert.Equal("CHG 5 NLN 49:0 0", ReadUntil(fromClient, "CHG"))
+        ' A going idle that NoIdle undoes stays undone with ShowAsMobile.
+        CurrentUser.Settings.NoIdle = True
+        MDMain.Instance.Online = True
+        Try
+            Send(client, "CHG 6 IDL 48:0 0" & vbCrLf & "PNG" & vbCrLf)
+            Assert.Equal("PNG", ReadUntil(fromClient, ""))
+        Finally
+            MDMain.Instance.Online = False
+        End Try
     End Sub
 
     <Fact>
