@@ -135,7 +135,7 @@ Public Class MDMain
         About.Show()
     End Sub
 
-    ''' <summary>The Today window, shown at sign-in while the MDToday setting is on and from the tray menu.</summary>
+    ''' <summary>The Today window, shown at each sign-in and from the tray menu.</summary>
     Public MDTodayWindow As frmMDToday
 
     Public Sub ShowMDToday()

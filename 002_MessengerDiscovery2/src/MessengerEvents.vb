@@ -365,7 +365,8 @@ Public Class MessengerEvents
                 WLMAPI.ChangeStatus(MessengerDiscovery2Core.MessengerAPI.Wrapper.WLMStatus.WLMStatus_InvisibleAppearingOffline)
             End If
 
-            If CurrentUser.Settings.MDToday Then MDMain.Instance.ShowMDToday()
+            ' The Today window is locked on (see the settings window), whatever value is stored.
+            MDMain.Instance.ShowMDToday()
             RaiseEvent SignIn()
         Catch ex As Exception
             MsgBox("RaiseSignIn error: " & ex.Message, MsgBoxStyle.Critical)

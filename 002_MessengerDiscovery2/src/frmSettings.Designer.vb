@@ -901,7 +901,7 @@ Partial Class frmSettings
         Me.AlertBlocked.AutoSize = True
         Me.AlertBlocked.Location = New System.Drawing.Point(6, 275)
         Me.AlertBlocked.Name = "AlertBlocked"
-        Me.AlertBlocked.Text = "Show an alert when a contact blocks me"
+        Me.AlertBlocked.Text = "Don't show alerts for contacts I have blocked"
         Me.NoAlertAway.AutoSize = True
         Me.NoAlertAway.Location = New System.Drawing.Point(6, 298)
         Me.NoAlertAway.Name = "NoAlertAway"

@@ -86,6 +86,7 @@ Public Class MessengerTests
             MessengerEvents.RaiseSignIn()
             Assert.Equal(5, m.SignInOfflineInterval)
             CurrentUser.Settings.SignInOffline = 1
+            CurrentUser.Settings.MDToday = False
             MessengerEvents.RaiseSignOut()
             Assert.Equal(0, m.SignInOfflineInterval)
             ' The minutes count from the sign-in (here a "minute" of 2 s), not from the program's start.
@@ -96,6 +97,8 @@ Public Class MessengerTests
                  End Sub)
             Threading.Thread.Sleep(1500)
             MessengerEvents.RaiseSignIn()
+            ' The Today window is locked on: a stored False does not keep it away.
+            Assert.True(OnUi(Function() m.MDTodayWindow.Visible))
             Threading.Thread.Sleep(1000)
             Assert.Equal(1, m.SignInOfflineInterval)
             Threading.Thread.Sleep(1500)

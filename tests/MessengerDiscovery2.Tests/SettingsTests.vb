@@ -153,13 +153,16 @@ Public Class SettingsTests
             f.SaveSettings()
             Assert.Equal("Einstellungen", m.SettingsToolStripMenuItem2.Text)
             Assert.Equal("Testish", RegistrySettings.GetString("Language", False, False))
+            ' Back to English: the tray menu reads English again.
+            f.LanguageSelection.SelectedItem = "English"
+            f.SaveSettings()
+            Assert.Equal("Settings", m.SettingsToolStripMenuItem2.Text)
         Finally
             f.Close()
             File.Delete(Path.Combine(dir, "Testish.ini"))
             File.Delete(Path.Combine(dir, "Oldish.ini"))
             MessengerDiscovery2Core.Settings.values.Language = "English"
             Language.Refreshlanguage()
-            m.SettingsToolStripMenuItem2.Text = "Settings"
         End Try
     End Sub
 
