@@ -52,10 +52,10 @@ Public NotInheritable Class CurrentUser
         End Get
     End Property
 
-    ''' <summary>The user's own folder, where the settings file lies.</summary>
+    ''' <summary>The program's folder in the user's application data (made if missing), there before any sign-in.</summary>
     Public Shared ReadOnly Property StorePath() As String
         Get
-            Return IO.Path.GetDirectoryName(UserSettings.Path)
+            Return IO.Directory.CreateDirectory(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MessengerDiscovery 2")).FullName
         End Get
     End Property
 End Class

@@ -96,6 +96,8 @@ Public Class frmURLCheck
             Dim resp As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
 
             Dim results As String = New StreamReader(resp.GetResponseStream()).ReadToEnd()
+            ' Closing the response gives its connection back for the next check.
+            resp.Close()
 
             Dim oXML As New XmlDocument
             Dim ndlInDatabase As XmlNodeList

@@ -21,6 +21,7 @@ Public Class UrlCheckUpdateTests
                                     Do
                                         Dim c As HttpListenerContext = listener.GetContext()
                                         Dim data() As Byte = Encoding.UTF8.GetBytes(body)
+                                        c.Response.ContentLength64 = data.Length ' as the services send: the client then keeps the connection
                                         c.Response.OutputStream.Write(data, 0, data.Length)
                                         c.Response.Close()
                                     Loop
@@ -82,6 +83,31 @@ Public Class UrlCheckUpdateTests
         Check("<response><in_database>true</in_database><verified>false</verified></response>", "http://unverified.example/")
         Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2))
         Assert.Equal({"http://clean.example/", "http://unverified.example/"}, File.ReadAllLines(log))
+    End Sub
+
+    <Fact>
+    Public Sub EveryCheckOfASessionAnswers()
+        TestHost.Main()
+        OnUi(Sub()
+                 Dim log As String = OpenLog()
+                 Serve("<response><in_database>false</in_database></response>")
+                 For i As Integer = 1 To 5
+                     Dim checker As New frmURLCheck(TestHost.Main())
+                     checker.strURL = "http://clean" & i & ".example/"
+                     checker.Check()
+                     Assert.True(WaitFor(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length = i), "check " & i)
+                 Next
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnExeUpdateIsSavedInTheProgramsFolderBeforeSignIn()
+        Dim m As MDMain = TestHost.Main()
+        Serve("installer bytes", "UpdateUrl")
+        Dim f As frmUpdate = OnUi(Function() New frmUpdate(m, ConfigurationManager.AppSettings("UpdateUrl") & "Update.exe", "", False))
+        ' What "Download now" runs on its thread after its message.
+        f.GetType().GetMethod("DownloadUpdateFile2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
+        Assert.Equal("installer bytes", File.ReadAllText(Path.Combine(CurrentUser.StorePath, "Update.exe")))
     End Sub
 
     <Fact>
