@@ -6,7 +6,7 @@
 set -e
 root=$(cd "$(dirname "$0")/.." && pwd)
 cd "$root"
-[ -f stubs/win32/libmdwin32.so ] || gcc -shared -fPIC -O2 -o stubs/win32/libmdwin32.so stubs/win32/win32.c -ldl
+[ stubs/win32/libmdwin32.so -nt stubs/win32/win32.c ] || gcc -shared -fPIC -O2 -o stubs/win32/libmdwin32.so stubs/win32/win32.c -ldl -lX11 -lXext
 dotnet build MessengerDiscovery2.sln -v q -nologo
 out=002_MessengerDiscovery2/src/bin/Debug/net48
 cp stubs/local.config "$out/"

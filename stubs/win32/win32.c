@@ -1,9 +1,14 @@
 /* Stand-in for the Windows DLLs that MessengerDiscovery 2 declares (user32, gdi32, kernel32,
    winmm, dwmapi, uxtheme, advapi32), mapped to this library by <dllmap> entries in app.config.
-   GetPrivateProfileStringW reads INI files for real; UpdateLayeredWindow, which Mono has no
-   layered windows for, saves the alert bitmap as a PNG ($MD_ALERT_PNG_DIR, else $TMPDIR or /tmp,
-   file alert-<hwnd>.png); the rest are plain stand-ins that let the callers go on.
-   Build: gcc -shared -fPIC -O2 -o stubs/win32/libmdwin32.so stubs/win32/win32.c -ldl */
+   GetPrivateProfileStringW reads INI files for real. ShowWindow shows (0: hides) the window on
+   the X display, a form of Mono's through its Control.Visible (so Mono creates its child windows
+   and knows it is shown; SW_SHOWNA does not activate the Alert). UpdateLayeredWindow, which Mono
+   has no layered windows for, moves and sizes the window to the point and size it is given and
+   puts the bitmap on it in a window of our own over Mono's, which the mouse goes through to the
+   window's children; it also saves the bitmap as a PNG ($MD_ALERT_PNG_DIR, else $TMPDIR or /tmp,
+   file alert-<hwnd>.png). The rest are plain stand-ins that let the callers go on.
+   Build: gcc -shared -fPIC -O2 -o stubs/win32/libmdwin32.so stubs/win32/win32.c -ldl -lX11 -lXext */
+#define _GNU_SOURCE             /* RTLD_DEFAULT */
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -12,6 +17,9 @@
 #include <ctype.h>
 #include <dlfcn.h>
 #include <pthread.h>
+#include <X11/Xlib.h>
+#include <X11/Xutil.h>
+#include <X11/extensions/shape.h>
 
 typedef uint16_t wchar16;
 typedef intptr_t H;                 /* handles and integer arguments of any width */
@@ -283,7 +291,118 @@ int PrintWindow(H hwnd, H hdc, H flags) { return 1; }
 H CreateRoundRectRgn(int l, int t, int r, int b, int w, int h) { return 1; }
 int SetWindowRgn(H hwnd, H rgn, int redraw) { return 1; }
 
-/* Writes the bitmap selected into hdcSrc to <dir>/alert-<hwnd>.png and tells its place on stderr. */
+/* ---- windows on the X display (Mono's windows: a control's Handle is its X client window, a
+   child of its "whole" window, which for a form is a child of the root) ---------------------- */
+
+static Display *xdpy;                /* a connection of our own to the display Mono draws on */
+
+static Display *xdisplay(void)
+{
+    if (!xdpy) xdpy = XOpenDisplay(NULL);
+    return xdpy;
+}
+
+/* hwnd's frame: its parent (Mono's whole window), unless that is the root. */
+static Window frame_of(Display *d, Window w)
+{
+    Window root, parent, *kids;
+    unsigned n;
+    if (!XQueryTree(d, w, &root, &parent, &kids, &n)) return 0;
+    if (kids) XFree(kids);
+    return parent == root ? w : parent;
+}
+
+/* Our picture window in a frame: a child of it above Mono's client window, which shows the
+   picture as its background and lets every mouse event through (an empty input shape) to the
+   windows below, as the child windows of a layered window take the mouse on Windows while only
+   the picture shows. Mono paints its own windows below it, unseen. */
+static struct { Window frame, pic; } pictures[64];
+
+static Window picture_window(Display *d, Window frame)
+{
+    Window root, parent, *kids;
+    unsigned n, i;
+    int j, slot = 0;
+    if (!XQueryTree(d, frame, &root, &parent, &kids, &n)) return 0;
+    for (j = 0; j < 64; j++) {
+        if (pictures[j].frame != frame) continue;
+        for (i = 0; i < n; i++) if (kids[i] == pictures[j].pic) break;
+        if (i < n) { XFree(kids); return pictures[j].pic; }
+    }
+    if (kids) XFree(kids);
+    for (j = 0; j < 64; j++) if (pictures[j].frame == frame || !pictures[j].frame) { slot = j; break; }
+    pictures[slot].frame = frame;
+    pictures[slot].pic = XCreateSimpleWindow(d, frame, 0, 0, 1, 1, 0, 0, 0);
+    XShapeCombineRectangles(d, pictures[slot].pic, ShapeInput, 0, 0, NULL, 0, ShapeSet, Unsorted);
+    XMapWindow(d, pictures[slot].pic);
+    return pictures[slot].pic;
+}
+
+/* Mono's WinForms keeps each control's visible state and bounds itself (and creates a form's
+   child windows as it shows it), where .NET learns them from the messages that ShowWindow and
+   UpdateLayeredWindow send on Windows. So a handle of Mono's is told through its Control's
+   property setter (Visible, Bounds), called on the calling thread; returns 0 for other windows. */
+static int control_set(H hwnd, const char *setter, void *value)
+{
+    void *(*loaded)(const char *) = (void *(*)(const char *))dlsym(RTLD_DEFAULT, "mono_image_loaded");
+    void *(*find)(void *, const char *, const char *) =
+        (void *(*)(void *, const char *, const char *))dlsym(RTLD_DEFAULT, "mono_class_from_name");
+    void *(*method)(void *, const char *, int) =
+        (void *(*)(void *, const char *, int))dlsym(RTLD_DEFAULT, "mono_class_get_method_from_name");
+    void *(*invoke)(void *, void *, void **, void **) =
+        (void *(*)(void *, void *, void **, void **))dlsym(RTLD_DEFAULT, "mono_runtime_invoke");
+    void *image = loaded && find && method && invoke ? loaded("System.Windows.Forms") : NULL;
+    void *klass = image ? find(image, "System.Windows.Forms", "Control") : NULL;
+    void *from = klass ? method(klass, "FromHandle", 1) : NULL;
+    void *set = klass ? method(klass, setter, 1) : NULL;
+    void *exc = NULL, *args[1] = { &hwnd };
+    void *c = from && set ? invoke(from, NULL, args, &exc) : NULL;
+    if (!c || exc) return 0;
+    args[0] = value;
+    invoke(set, c, args, &exc);
+    return 1;
+}
+
+/* One 8-bit channel placed in a visual's colour mask. */
+static unsigned long channel(unsigned v, unsigned long mask)
+{
+    int shift = 0, bits = 0;
+    while (mask && !(mask & 1)) { mask >>= 1; shift++; }
+    while (mask & 1) { mask >>= 1; bits++; }
+    return (unsigned long)(bits >= 8 ? v << (bits - 8) : v >> (8 - bits)) << shift;
+}
+
+/* Puts w x h pixels of 32-bit ARGB (rows stride bytes apart) on the frame's picture window, over
+   black where they are not opaque. */
+static void show_picture(Display *d, Window frame, const uint8_t *argb, int stride, int w, int h)
+{
+    Window pic = picture_window(d, frame);
+    XWindowAttributes wa;
+    if (!pic || !XGetWindowAttributes(d, pic, &wa) || wa.visual->class != TrueColor) return;
+    XImage *img = XCreateImage(d, wa.visual, wa.depth, ZPixmap, 0, NULL, w, h, 32, 0);
+    img->data = malloc((size_t)img->bytes_per_line * h);
+    for (int y = 0; y < h; y++)
+        for (int i = 0; i < w; i++) {
+            uint32_t p = ((const uint32_t *)(argb + (size_t)y * stride))[i], a = p >> 24;
+            XPutPixel(img, i, y, channel(((p >> 16) & 255) * a / 255, wa.visual->red_mask)
+                               | channel(((p >> 8) & 255) * a / 255, wa.visual->green_mask)
+                               | channel((p & 255) * a / 255, wa.visual->blue_mask));
+        }
+    Pixmap pixmap = XCreatePixmap(d, pic, w, h, wa.depth);
+    GC gc = XCreateGC(d, pixmap, 0, NULL);
+    XPutImage(d, pixmap, gc, img, 0, 0, 0, 0, w, h);
+    XFreeGC(d, gc);
+    XDestroyImage(img);
+    XSetWindowBackgroundPixmap(d, pic, pixmap);
+    XFreePixmap(d, pixmap);
+    XMoveResizeWindow(d, pic, 0, 0, w, h);
+    XRaiseWindow(d, pic);
+    XClearWindow(d, pic);
+}
+
+/* Moves hwnd (a form of Mono's through its Control.Bounds) to pptDst at psize and puts the bitmap
+   selected into hdcSrc (from pptSrc) on it; also writes that bitmap to <dir>/alert-<hwnd>.png and
+   tells its place on stderr. */
 int UpdateLayeredWindow(H hwnd, H hdcDst, void *pptDst, void *psize, H hdcSrc, void *pptSrc,
                         int crKey, void *pblend, int flags)
 {
@@ -291,6 +410,11 @@ int UpdateLayeredWindow(H hwnd, H hdcDst, void *pptDst, void *psize, H hdcSrc, v
         { 0x557CF406, 0x1A04, 0x11D3, { 0x9A, 0x73, 0x00, 0x00, 0xF8, 0x1E, 0xF3, 0x2E } };
     int (*save)(void *, const wchar16 *, const void *, const void *) =
         (int (*)(void *, const wchar16 *, const void *, const void *))gdiplus("GdipSaveImageToFile");
+    int (*lockbits)(void *, const int32_t *, unsigned, int, void *) =
+        (int (*)(void *, const int32_t *, unsigned, int, void *))gdiplus("GdipBitmapLockBits");
+    int (*unlockbits)(void *, void *) = (int (*)(void *, void *))gdiplus("GdipBitmapUnlockBits");
+    int (*width)(void *, uint32_t *) = (int (*)(void *, uint32_t *))gdiplus("GdipGetImageWidth");
+    int (*height)(void *, uint32_t *) = (int (*)(void *, uint32_t *))gdiplus("GdipGetImageHeight");
     pthread_mutex_lock(&lock);
     DC *d = find_dc(hdcSrc);
     void *image = d ? d->selected : NULL;
@@ -305,13 +429,58 @@ int UpdateLayeredWindow(H hwnd, H hdcDst, void *pptDst, void *psize, H hdcSrc, v
     snprintf(path, sizeof path, "%s/alert-%ld.png", dir, (long)hwnd);
     utf16_from8(path, wpath, 4096);
     if (pptDst) fprintf(stderr, "%s at %d,%d\n", path, ((int *)pptDst)[0], ((int *)pptDst)[1]);
-    return save(image, wpath, &png, NULL) == 0;
+    int saved = save(image, wpath, &png, NULL) == 0;
+
+    /* The part of the picture to show: psize from pptSrc, within the bitmap. */
+    uint32_t iw = 0, ih = 0;
+    if (!lockbits || !unlockbits || !width || !height || width(image, &iw) || height(image, &ih)) return saved;
+    int32_t r[4] = { pptSrc ? ((int *)pptSrc)[0] : 0, pptSrc ? ((int *)pptSrc)[1] : 0, 0, 0 };
+    r[2] = psize ? ((int *)psize)[0] : (int)iw - r[0];
+    r[3] = psize ? ((int *)psize)[1] : (int)ih - r[1];
+    if (r[0] < 0 || r[1] < 0 || r[2] <= 0 || r[3] <= 0 || r[0] + r[2] > (int)iw || r[1] + r[3] > (int)ih)
+        return saved;
+    struct { uint32_t w, h; int32_t stride; int32_t format; uint8_t *scan0; uintptr_t reserved[8]; } bits;
+    if (lockbits(image, r, 1 /* read */, 0x26200A /* 32bppARGB */, &bits)) return saved;
+    int32_t bounds[4] = { pptDst ? ((int *)pptDst)[0] : 0, pptDst ? ((int *)pptDst)[1] : 0, r[2], r[3] };
+    int mono = pptDst && control_set(hwnd, "set_Bounds", bounds);
+    pthread_mutex_lock(&lock);
+    Display *x = xdisplay();
+    Window frame = x ? frame_of(x, hwnd) : 0;
+    if (frame) {
+        if (!mono && pptDst) XMoveResizeWindow(x, frame, bounds[0], bounds[1], r[2], r[3]);
+        else if (!mono) XResizeWindow(x, frame, r[2], r[3]);
+        show_picture(x, frame, bits.scan0, bits.stride, r[2], r[3]);
+        XSync(x, False);
+    }
+    pthread_mutex_unlock(&lock);
+    unlockbits(image, &bits);
+    return saved;
+}
+
+/* Shows hwnd (with its frame), or with 0 (SW_HIDE) hides it; returns whether it was visible
+   before. Mono shows a form without activating it when its ShowWithoutActivation says so, as
+   the Alert's does for SW_SHOWNA; other windows are only mapped, never activated. */
+int ShowWindow(H hwnd, int cmd)
+{
+    XWindowAttributes wa;
+    int was = 0, visible = cmd != 0;
+    pthread_mutex_lock(&lock);
+    Display *x = xdisplay();
+    Window frame = x && hwnd ? frame_of(x, hwnd) : 0;
+    if (frame && XGetWindowAttributes(x, hwnd, &wa)) was = wa.map_state == IsViewable;
+    pthread_mutex_unlock(&lock);
+    if (control_set(hwnd, "set_Visible", &visible) || !frame) return was;
+    pthread_mutex_lock(&lock);
+    if (!visible) XUnmapWindow(x, frame);
+    else { XMapWindow(x, hwnd); XMapWindow(x, frame); }
+    XSync(x, False);
+    pthread_mutex_unlock(&lock);
+    return was;
 }
 
 /* ---- user32 windows ---------------------------------------------------------------------- */
 
 int SetWindowPos(H hwnd, H after, int x, int y, int cx, int cy, unsigned flags) { return 1; }
-int ShowWindow(H hwnd, int cmd) { return 1; }
 void keybd_event(int vk, int scan, int flags, H extra) { }
 int SetForegroundWindow(H hwnd) { return 1; }
 H GetForegroundWindow(void) { return 0; }

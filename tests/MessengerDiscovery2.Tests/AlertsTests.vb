@@ -46,6 +46,18 @@ Public Class AlertsTests
                  Assert.Equal(0, CType(q(1), Alert).iRegion)
                  Assert.Equal(1, second.iRegion)
              End Sub)
+        ' The alert shows on the screen, at its place, with its picture.
+        Dim picture As Bitmap = Nothing, place As Point, shot As New Bitmap(1, 1)
+        OnUi(Sub()
+                 picture = New Bitmap(Path.Combine(dir, "alert-" & CType(q(0), Alert).Handle.ToInt64() & ".png"))
+                 place = CType(q(0), Alert).Location
+             End Sub)
+        For i As Integer = 1 To 50
+            Using g As Graphics = Graphics.FromImage(shot) : g.CopyFromScreen(place.X + 5, place.Y + 50, 0, 0, New Size(1, 1)) : End Using
+            If shot.GetPixel(0, 0).ToArgb() = picture.GetPixel(5, 50).ToArgb() Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(picture.GetPixel(5, 50).ToArgb(), shot.GetPixel(0, 0).ToArgb())
         ' A click on an alert opens the conversation in the messenger.
         OpenBridge()
         OnUi(Sub() GetType(Alert).GetMethod("Alert_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(q(0), {Nothing, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)}))
