@@ -25,6 +25,7 @@ Module ClientMain
     Private psm As String = ""
     Private media As String = ""
     Private msnObj As String = "0"
+    Private format As String = "FN=Segoe%20UI; EF=; CO=0; CS=1; PF=0"
     Private ReadOnly machineGuid As String = "{" & Guid.NewGuid().ToString() & "}"
     Private ns As LineConnection
     Private signOutReported As Boolean = True
@@ -131,6 +132,9 @@ Module ClientMain
                 End If
                 SendUux()
             Case "chat" : Chat(email, text)
+            Case "font" : format = rest
+            Case "invite"
+                If Switchboards.ContainsKey(email) Then Switchboards(email).Invite(text.ToLower) Else Say("(no conversation with " & email & ")")
             Case "typing"
                 Conversation(email).Post("U", Encoding.UTF8.GetBytes("MIME-Version: 1.0" & vbCrLf & _
                     "Content-Type: text/x-msmsgscontrol" & vbCrLf & "TypingUser: " & MyEmail & vbCrLf & vbCrLf & vbCrLf))
@@ -154,7 +158,7 @@ Module ClientMain
             Case "toastclose" : Bridge.Send("TOASTCLOSE " & email & " 0")
             Case Else
                 Say("(commands: status NLN|BSY|AWY|IDL|BRB|PHN|LUN|HDN, name text, psm text, music artist - song, " & _
-                    "chat email text, typing email, close email, block email, unblock email, add email, delete email, " & _
+                    "chat email text, font FN=name; EF=BIUS; CO=bgr, invite email other, typing email, close email, block email, unblock email, add email, delete email, " & _
                     "signin, signout, toastclick id, toastoptions id, toastclose id, quit)")
         End Select
     End Sub
@@ -387,7 +391,7 @@ Module ClientMain
     Private Sub Chat(ByVal email As String, ByVal text As String)
         Conversation(email).Post("A", Encoding.UTF8.GetBytes("MIME-Version: 1.0" & vbCrLf & _
             "Content-Type: text/plain; charset=UTF-8" & vbCrLf & _
-            "X-MMS-IM-Format: FN=Segoe%20UI; EF=; CO=0; CS=1; PF=0" & vbCrLf & vbCrLf & text))
+            "X-MMS-IM-Format: " & format & vbCrLf & vbCrLf & text))
     End Sub
 
     ''' <summary>The conversation with this contact, opened with XFR SB if there is none.</summary>

@@ -69,6 +69,11 @@ Public Class ClientSwitchboard
         pending.Clear()
     End Sub
 
+    ''' <summary>Calls another contact into this conversation.</summary>
+    Public Sub Invite(ByVal other As String)
+        SendLine("CAL " & NextTrid() & " " & other)
+    End Sub
+
     Public Sub Close()
         If Conn IsNot Nothing Then SendLine("OUT")
         Forget()
