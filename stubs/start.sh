@@ -12,8 +12,14 @@ out=002_MessengerDiscovery2/src/bin/Debug/net48
 cp stubs/local.config "$out/"
 mono stubs/MessengerServer/bin/Debug/net48/MessengerServer.exe 18630 18631 > /tmp/messenger-server.log 2>&1 &
 mono stubs/WebServices/bin/Debug/net48/WebServices.exe --port 8090 "$@" > /tmp/web-services.log 2>&1 &
-trap 'kill $(jobs -p) 2>/dev/null' EXIT
+# The display, as tests/run starts it: Xvfb writes the display's number once it takes connections
+# (-displayfd), where xvfb-run can wait for ever for a ready signal sent before its `wait`.
+ready=$(mktemp)
+Xvfb ":${MD_DISPLAY:-99}" -displayfd 3 -screen 0 1280x1024x24 -ac 3> "$ready" 2>/dev/null &
+trap 'kill $(jobs -p) 2>/dev/null; rm -f "$ready"' EXIT
+until [ -s "$ready" ]; do kill -0 $! || exit 1; sleep 0.1; done
+export DISPLAY=:$(cat "$ready")
 cd "$out"
 # trayer (Debian package) is the system tray the tray icon docks in, where it is installed.
-PATH="$root/stubs/bin:$PATH" MONO_IOMAP=all xvfb-run -n "${MD_DISPLAY:-99}" -s "-screen 0 1280x1024x24 -ac" \
-  sh -c '(command -v trayer >/dev/null && trayer --edge top --align right --widthtype request --height 24 &); sleep 1; exec mono MessengerDiscovery2.exe'
+(command -v trayer >/dev/null && trayer --edge top --align right --widthtype request --height 24 &); sleep 1
+PATH="$root/stubs/bin:$PATH" MONO_IOMAP=all mono MessengerDiscovery2.exe

@@ -4,6 +4,7 @@ using System.Configuration;
 using System.Diagnostics;
 using System.Linq;
 using System.Net;
+using System.Reflection;
 using System.Text.RegularExpressions;
 using System.Threading;
 using FacebookChat;
@@ -42,14 +43,29 @@ namespace FacebookChat.Tests
             c.ContactInfoAvailable += (id, h, b) => add($"info {id} {b}");
             c.Login();
             Assert.True(Wait(log, Done), string.Join("\n", log) + c.ErrorMessageExtended);
+            Assert.True(!c.Online || ChannelConnected(c), "channel connected");
             return c;
+        }
+
+        /// <summary>
+        /// Waits until the session polls its channel: the reconnect after SignInComplete has set the
+        /// host. A message the service stores before then comes only as history, not as a message.
+        /// </summary>
+        public static bool ChannelConnected(FacebookChat c)
+        {
+            FieldInfo host = typeof(FacebookMessages).GetField("host", BindingFlags.NonPublic | BindingFlags.Instance);
+            return Until(() => host.GetValue(c.Messages) != null);
         }
 
         public static bool Wait(List<string> log, string pattern, int count = 1)
         {
+            return Until(() => { lock (log) return log.Count(l => Regex.IsMatch(l, pattern)) >= count; });
+        }
+
+        public static bool Until(Func<bool> done)
+        {
             for (DateTime end = DateTime.Now.AddSeconds(25); DateTime.Now < end; Thread.Sleep(100))
-                lock (log)
-                    if (log.Count(l => Regex.IsMatch(l, pattern)) >= count) return true;
+                if (done()) return true;
             return false;
         }
     }
@@ -132,10 +148,7 @@ namespace FacebookChat.Tests
         /// </summary>
         public bool Until(Func<FacebookService.Account, bool> done)
         {
-            for (DateTime end = DateTime.Now.AddSeconds(25); DateTime.Now < end; Thread.Sleep(100))
-                lock (Service)
-                    if (done(Service.Accounts[0])) return true;
-            return false;
+            return Session.Until(() => { lock (Service) return done(Service.Accounts[0]); });
         }
 
         public void Dispose()

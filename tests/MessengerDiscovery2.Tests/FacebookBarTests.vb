@@ -106,6 +106,7 @@ Public Class FacebookBarTests
                  End Sub)
             Dim list As ListView = m.FBWindow.ContactListView
             Assert.True(Until(Function() OnUi(Function() list.Items.Count = 1 AndAlso list.Items(0).Text = "Bob")), "Bob in the list")
+            Assert.True(Session.ChannelConnected(m.FBChat), "Alice's channel connected")
 
             Dim w As FacebookIMWindow = Nothing
             OnUi(Sub()
