@@ -522,12 +522,18 @@ namespace FacebookChat
                     return;
                 }
             }
+            // A Logout during sign-in ends the thread here, before it goes online.
+            if (CancelFacebook)
+            {
+                RaiseLoggedOut();
+                return;
+            }
             // Online becomes true only after the contact list has loaded. Handlers receiving
             // SignInComplete therefore already see Online as true.
             _Online = true;
             UpdateLogInProgress(ELogInProgress.SignInComplete);
 
-            // The message thread is started at most once per instance, and only after a complete
+            // The message thread is started at most once per sign-in, and only after a complete
             // sign-in.
             if (MessageThread == null)
             {
@@ -581,6 +587,9 @@ namespace FacebookChat
         {
             // A second Login while the worker thread reference is set does nothing.
             if (FacebookThread != null) return;
+            // A Login after Logout starts with the cancel flags cleared.
+            CancelFacebook = false;
+            CancelMessageCheck = false;
             FacebookThread = new Thread(WorkingThread);
             FacebookThread.IsBackground = true;
             FacebookThread.Start();
@@ -741,8 +750,12 @@ namespace FacebookChat
                     index = resStr.LastIndexOf(search, index);
                     search = " value=\"";
                     index = resStr.IndexOf(search, index);
-                    index += search.Length;
-                    int endIndex = resStr.IndexOf('\"', index);
+                    int endIndex = -1;
+                    if (index > -1)
+                    {
+                        index += search.Length;
+                        endIndex = resStr.IndexOf('\"', index);
+                    }
                     if (index > -1 && endIndex > -1)
                         User.POSTFORM_ID = resStr.Substring(index, endIndex - index);
                     else

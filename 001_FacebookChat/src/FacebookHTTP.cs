@@ -36,7 +36,7 @@ namespace FacebookChat
             {
                 HttpWebRequest request = (HttpWebRequest)HttpWebRequest.Create(URL);
                 request.UserAgent = "Mozilla/4.0 (compatible; MSIE 7.0; Windows NT 6.1; Trident/4.0; .NET CLR 2.0.50727;)";
-                request.Accept = "Accept: */*";
+                request.Accept = "*/*";
                 request.Headers.Add(HttpRequestHeader.AcceptEncoding, "gzip,deflate");
                 // Every request carries the current shared cookie set, read at creation time.
                 request.Headers.Add(HttpRequestHeader.Cookie, FacebookChat.Cookies.ToString());
@@ -134,10 +134,11 @@ namespace FacebookChat
                     int pos = html.IndexOf("name=\"" + name + "\"");
                     if (pos < 0) return null;
                     // Steps back to the start of the tag so the value attribute is found even if
-                    // it precedes name.
+                    // it precedes name; it must stand before the tag's end.
                     pos = html.LastIndexOf("<", pos);
+                    int tagEnd = html.IndexOf(">", pos);
                     pos = html.IndexOf("value=\"", pos);
-                    if (pos < 0) return null;
+                    if (pos < 0 || pos > tagEnd) return null;
                     // Skips the seven characters of value=".
                     pos += 7;
                     int endpos = html.IndexOf("\"", pos);

@@ -1,3 +1,4 @@
+using System.Text.RegularExpressions;
 using Xunit;
 
 namespace FacebookChat.Tests
@@ -115,6 +116,14 @@ namespace FacebookChat.Tests
                 carol.Do("logout");
                 Assert.True(carol.Wait("online False"));
                 Assert.True(carol.Wait("loggedout", 2));
+                // A Logout during sign-in ends it before SignInComplete; a later Login signs in anew.
+                carol.Do("login");
+                carol.Do("logout");
+                Assert.True(carol.Wait("loggedout", 3));
+                Assert.Single(Regex.Matches(carol.ToString(), "progress " + ELogInProgress.SignInComplete));
+                carol.Do("login");
+                Assert.True(carol.Wait("progress " + ELogInProgress.SignInComplete, 2), carol.ToString());
+                Assert.Equal(3, Regex.Matches(carol.ToString(), "loggedout").Count);
             }
             Assert.True(alice.Wait($"status Carol King {FacebookStatus.Available}>{FacebookStatus.Offline}"));
         }

@@ -110,6 +110,7 @@ namespace FacebookChat.Tests
                     case "info": c.GetContactInfo(id); break;
                     case "contacts": c.Contacts.OnlineList().ForEach(o => Console.WriteLine($"online {o.Name} {o.Status} {o.ProfilePicLargeSrc}")); break;
                     case "logout": c.Logout(); Console.WriteLine("online " + c.Online); break;
+                    case "login": c.Login(); break;
                 }
             }
         }
