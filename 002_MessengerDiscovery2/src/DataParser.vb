@@ -43,9 +43,9 @@ Public Class DataParser
 
         Case "USR"
           Dim strParams() As String = Split(strData, " ")
-          ' Only for versions above 18. The first "USR x OK ... 1 0" sets USROKStart, and the
+          ' Only for versions 18 and above. The first "USR x OK ... 1 0" sets USROKStart, and the
           ' second turns on AllowEvents. Anything before that is treated as initial state.
-          If MDMain.Instance.MSNPVer > 18 Then
+          If MDMain.Instance.MSNPVer >= 18 Then
 
             If UBound(strParams) = 5 AndAlso strParams(2) = "OK" AndAlso strParams(4) = "1" AndAlso strParams(5) = "0" Then
               If MDMain.Instance.USROKStart = True Then MDMain.Instance.AllowEvents = True

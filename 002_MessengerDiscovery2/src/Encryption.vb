@@ -11,7 +11,7 @@ Public Class Encryption
     Dim sha1Obj As New SHA1CryptoServiceProvider
     Dim Result As Byte() = Nothing
     Try
-      Dim FS As New FileStream(pathName, FileMode.Open)
+      Dim FS As New FileStream(pathName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
 
       Result = sha1Obj.ComputeHash(FS)
       FS.Close()

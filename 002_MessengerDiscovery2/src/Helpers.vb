@@ -176,8 +176,8 @@ Public Class Helpers
         ' The region excludes its right and bottom edges, so +1 keeps the last pixel column and
         ' row inside it.
         Dim rgn As IntPtr = CreateRoundRectRgn(0, 0, f.Width + 1, f.Height + 1, radius, radius)
-        SetWindowRgn(f.Handle, rgn, True)
-        DeleteObject(rgn)
+        ' Once set, the region belongs to the window; it is freed here only if setting it failed.
+        If SetWindowRgn(f.Handle, rgn, True) = 0 Then DeleteObject(rgn)
     End Sub
 
     Public Shared Sub ShowInactiveTopmost(frm As Form)
@@ -231,7 +231,7 @@ Public Class Helpers
     End Sub
 
     ''' <summary>
-    ''' The length after the email and nickname counts every character after the first CRLF. With
+    ''' The length after the email and nickname counts every UTF-8 byte after the first CRLF. With
     ''' font Verdana, an empty effect, colour 0, no custom nick and the message "hi", the headers
     ''' and blank line take 109, so the line reads "MSG &lt;Email&gt; &lt;nickname&gt; 111".
     ''' </summary>
@@ -254,7 +254,7 @@ Public Class Helpers
         ' blank CRLF.
         GenerateRecvMessage = GenerateRecvMessage & Message
         'add header
-        GenerateRecvMessage = "MSG " & Email & " " & nickname & " " & Len(GenerateRecvMessage) & vbCrLf & GenerateRecvMessage
+        GenerateRecvMessage = "MSG " & Email & " " & nickname & " " & Text.Encoding.UTF8.GetByteCount(GenerateRecvMessage) & vbCrLf & GenerateRecvMessage
     End Function
 
     ''' <summary>
@@ -443,7 +443,7 @@ Public Class Helpers
 
     Public Shared Function CopyDirectory(SourcePath As String, DestinationPath As String, overwriteexisting As Boolean) As Boolean
 
-        CopyDirectory = False
+        CopyDirectory = True
         Dim file As IO.FileInfo
         Dim folder As IO.DirectoryInfo
         Dim sfld As String
@@ -474,7 +474,7 @@ Public Class Helpers
                     End If
                 Next
             End If
-            Return True
+            Return CopyDirectory
 
         Catch ex As Exception
             Return False

@@ -228,9 +228,9 @@ Public Class Message
                 ' Each header line must contain a space, or Substring(0, -1) throws here. Nothing
                 ' in this getter catches it.
                 If _Header(i).Substring(0, _Header(i).IndexOf(" ")) = "P4-Context:" Then
-                    ' The result keeps the leading space. For example, "P4-Context: Room" returns
-                    ' " Room".
-                    Return _Header(i).Substring(_Header(i).IndexOf(" "))
+                    ' The result has no leading space. For example, "P4-Context: Room" returns
+                    ' "Room".
+                    Return _Header(i).Substring(_Header(i).IndexOf(" ") + 1)
                 End If
             Next
             Return Nothing

@@ -444,14 +444,18 @@ Public Class MessengerEvents
                 If CurrentUser.Settings.Alert_ContactPSM Then Contact.ShowAlert(String.Format(Language.EventLog("PSMChange", "Changed thier personal message to: ""{0}"""), Contact.PersonalMessage))
                 Contact.LogEvent(String.Format(Language.EventLog("PSMChange", "Changed thier personal message to: ""{0}"""), Contact.PersonalMessage), frmEventLog.MD_EVENTLOG_ICON.MD_ONLINE_ICON)
             Case ContactProperty.CurrentMusic
-                If CurrentUser.Settings.Alert_ContactMusic Then
-                    ' The template is formatted twice. First CurrentMediaFormat fills {0}, then
-                    ' song and artist fill the placeholders that format brings in. With the
-                    ' default template and a format of "{0} - {1}", song X and artist Y give: Is
-                    ' now listening to "X - Y".
-                    Contact.ShowAlert(String.Format(String.Format(Language.EventLog("MusicChange", "Is now listening to ""{0}"""), Contact.CurrentMediaFormat), Contact.CurrentMediaSong, Contact.CurrentMediaArtist))
-                End If
-                Contact.LogEvent(String.Format(String.Format(Language.EventLog("MusicChange", "Is now listening to ""{0}"""), Contact.CurrentMediaFormat), Contact.CurrentMediaSong, Contact.CurrentMediaArtist), frmEventLog.MD_EVENTLOG_ICON.MD_ONLINE_ICON)
+                Try
+                    If CurrentUser.Settings.Alert_ContactMusic Then
+                        ' The template is formatted twice. First CurrentMediaFormat fills {0}, then
+                        ' song, artist and album fill the placeholders that format brings in. With
+                        ' the default template and a format of "{0} - {1}", song X and artist Y
+                        ' give: Is now listening to "X - Y". A format they can't fill shows and
+                        ' logs nothing.
+                        Contact.ShowAlert(String.Format(String.Format(Language.EventLog("MusicChange", "Is now listening to ""{0}"""), Contact.CurrentMediaFormat), Contact.CurrentMediaSong, Contact.CurrentMediaArtist, Contact.CurrentMediaAlbum))
+                    End If
+                    Contact.LogEvent(String.Format(String.Format(Language.EventLog("MusicChange", "Is now listening to ""{0}"""), Contact.CurrentMediaFormat), Contact.CurrentMediaSong, Contact.CurrentMediaArtist, Contact.CurrentMediaAlbum), frmEventLog.MD_EVENTLOG_ICON.MD_ONLINE_ICON)
+                Catch ex As FormatException
+                End Try
         End Select
 
         RaiseEvent ContactPropertyChange(Connection, Contact, ContactProperty)

@@ -11,9 +11,9 @@ Module Native
 
     Declare Function EnumWindows Lib "user32" (ByVal x As MyDelegateCallBack, ByVal y As Integer) As Integer
 
-    Declare Function IsWindowVisible Lib "user32" (ByVal hwnd As Long) As Long
+    Declare Function IsWindowVisible Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
-    Declare Function GetParent Lib "user32" (ByVal hwnd As Long) As Long
+    Declare Function GetParent Lib "user32" (ByVal hwnd As IntPtr) As IntPtr
 
     Declare Auto Function GetClassName Lib "user32" Alias "GetClassName" (ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Integer) As Integer
 

@@ -35,7 +35,7 @@ Public Class NotifyCommand
                 Dim nextGtag As XmlElement
                 For Each nextGtag In nextXMLDocument.FirstChild.ChildNodes
                     ' Status/CurrentMedia for contact
-                    If nextGtag.Name = "s" And nextGtag.Attributes("n").InnerText = "IM" Then
+                    If nextGtag.Name = "s" AndAlso nextGtag.Attributes("n").InnerText = "IM" Then
                         If nextGtag("Status") IsNot Nothing Then _
                            nextContact.StatusCode = nextGtag("Status").InnerText
 
@@ -82,7 +82,7 @@ Public Class NotifyCommand
                     End If
 
                     ' personal Message / nickname
-                    If nextGtag.Name = "s" And nextGtag.Attributes("n").InnerText = "PE" Then
+                    If nextGtag.Name = "s" AndAlso nextGtag.Attributes("n").InnerText = "PE" Then
                         ' Both values are stored HTML-decoded.
                         If nextGtag("FriendlyName") IsNot Nothing Then _
                            nextContact.FriendlyNameEncoded = Web.HttpUtility.HtmlDecode(nextGtag("FriendlyName").InnerText)

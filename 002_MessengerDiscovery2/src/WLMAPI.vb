@@ -188,8 +188,8 @@ Public Class WLMAPI
 
     Public Shared Function DeleteContact(ByVal Contact As Contact, ByVal Confrim As Boolean) As Boolean
         If Contact Is Nothing Then Return False
-        ' Any answer other than No goes ahead with the deletion.
-        If MsgBox(String.Format(Language.Contacts("DeleteAsk", "Are you sure you want to delete {0}?"), _
+        ' With Confrim, any answer other than No goes ahead with the deletion.
+        If Confrim AndAlso MsgBox(String.Format(Language.Contacts("DeleteAsk", "Are you sure you want to delete {0}?"), _
                                 Contact.Email), _
                   MsgBoxStyle.Question + MsgBoxStyle.YesNo, _
                   "MessengerDiscovery") = MsgBoxResult.No _

@@ -75,7 +75,7 @@ Public Class frmURLCheck
         Try
             'Fire it up
 
-            Dim NamePairs As String = "url=" & Helpers.Base64Encode(strURL)
+            Dim NamePairs As String = "url=" & Uri.EscapeDataString(Helpers.Base64Encode(strURL))
 
             Dim request As HttpWebRequest = CType(WebRequest.Create(System.Configuration.ConfigurationManager.AppSettings("URLCheckUrl")), HttpWebRequest)
             request.ContentType = "application/x-www-form-urlencoded"

@@ -77,7 +77,7 @@ Public Class frmUpdate
 
             Process.Start(CurrentUser.StorePath & "\Update.exe")
         Catch ex As Exception
-
+            MsgBox(Language.Update("DownloadFailed", "The update could not be downloaded and started:") & " " & ex.Message, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 

@@ -120,11 +120,12 @@ Public Class MessengerTests
         SendPayload(server, "UBX bob@example.com 1", "<Data><PSM>two</PSM><CurrentMedia></CurrentMedia></Data>")
         SendPayload(server, "UBX bob@example.com 1", "<Data><PSM>two</PSM><CurrentMedia>P\0Music\01\0{0} - {1}\0Song\0Artist\0</CurrentMedia></Data>")
         SendPayload(server, "UBX bob@example.com 1", "<Data><PSM>two</PSM><CurrentMedia>P\0Music\01\0{0} - {1}\0Tune\0Other\0</CurrentMedia></Data>")
+        SendPayload(server, "UBX bob@example.com 1", "<Data><PSM>two</PSM><CurrentMedia>P\0Music\01\0{0} - {1} ({2})\0Tune\0Other\0Album\0</CurrentMedia></Data>")
         Send(server, "FLN bob@example.com" & vbCrLf)
         Send(server, "FLN bob@example.com" & vbCrLf)
         ReadUntil(fromServer, "FLN") : ReadUntil(fromServer, "FLN")
         Assert.Equal({"bob@example.com: Signed in as Available", "bob@example.com: Was Available, is now Busy", "bob@example.com: Is now called ""Bobby""",
-                      "bob@example.com: Changed thier personal message to: ""two""", "bob@example.com: Is now listening to ""Song - Artist""", "bob@example.com: Is now listening to ""Tune - Other""", "bob@example.com: Signed out"}, Rows())
+                      "bob@example.com: Changed thier personal message to: ""two""", "bob@example.com: Is now listening to ""Song - Artist""", "bob@example.com: Is now listening to ""Tune - Other""", "bob@example.com: Is now listening to ""Tune - Other (Album)""", "bob@example.com: Signed out"}, Rows())
     End Sub
 
     <Fact>
@@ -247,7 +248,7 @@ Public Class MessengerTests
     Public Sub NotifyCommandCopiesStatusNameAndPersonalMessage()
         UiMain()
         Dim payload As String = "Routing: 1.0" & vbCrLf & "From: ivy@example.com" & vbCrLf & vbCrLf & "Reliability: 1.0" & vbCrLf & vbCrLf & "Notification: 1.0" & vbCrLf & "Content-Type: application/user+xml" & vbCrLf & vbCrLf &
-            "<user><s n=""IM""><Status>AWY</Status></s><s n=""PE""><FriendlyName>Ivy &amp; Co</FriendlyName><PSM>out</PSM></s></user>"
+            "<user><sep /><s n=""IM""><Status>AWY</Status></s><s n=""PE""><FriendlyName>Ivy &amp; Co</FriendlyName><PSM>out</PSM></s></user>"
         Dim n As New NotifyCommand(Nothing, "NFY PUT 1", Encoding.UTF8.GetBytes(payload))
         Dim ivy As Contact = ContactHandler.Find("ivy@example.com", False)
         Assert.Equal("AWY", ivy.StatusCode)

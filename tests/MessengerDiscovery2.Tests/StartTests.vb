@@ -12,6 +12,12 @@ Public Class StartTests
         Assert.Equal("VER 1 MSNP15 CVR0", ReadLine(client))
         Assert.Equal(15, MDMain.Instance.MSNPVer)
         Assert.True(MDMain.Instance.AllowEvents)
+        ' MSNP18 allows events from the second "USR x OK ... 1 0" on.
+        For Each line As String In {"VER 2 MSNP18 CVR0", "USR 3 OK alice@example.com 1 0", "USR 4 OK alice@example.com 1 0"}
+            Send(server, line & vbCrLf)
+            Assert.Equal(line, ReadLine(client))
+            Assert.Equal(line.StartsWith("USR 4"), MDMain.Instance.AllowEvents)
+        Next
     End Sub
 
     <Fact>
@@ -48,5 +54,24 @@ Public Class StartTests
         Assert.EndsWith(vbCrLf & vbCrLf & "hello é", rebuilt)
         Assert.Contains("EF=U;", rebuilt)
         Assert.Equal("MSG bob@example.com Bob " & Encoding.UTF8.GetByteCount(rebuilt), m.PayloadHeader())
+        m.ChatName = "Room"
+        m.ChatName = m.ChatName
+        Assert.Equal("Room", m.ChatName)
+        ' A message the program makes up counts its payload in bytes too.
+        Dim made() As String = Helpers.GenerateRecvMessage("N", "100", "é", "0", "", "Verdana").Split({vbCrLf}, 2, StringSplitOptions.None)
+        Assert.Equal("MSG 100 N " & Encoding.UTF8.GetByteCount(made(1)), made(0))
+    End Sub
+
+    <Fact>
+    Public Sub CopyDirectoryReportsASubfolderItCouldNotCopy()
+        Dim source As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")), target As String = source & "-copy"
+        Directory.CreateDirectory(Path.Combine(source, "sub"))
+        File.WriteAllText(Path.Combine(source, "sub", "a.txt"), "new")
+        Directory.CreateDirectory(Path.Combine(target, "sub"))
+        File.WriteAllText(Path.Combine(target, "sub", "a.txt"), "old")
+        Assert.False(Helpers.CopyDirectory(source, target, False))
+        Assert.True(Helpers.CopyDirectory(source, target, True))
+        Assert.Equal("new", File.ReadAllText(Path.Combine(target, "sub", "a.txt")))
+        Directory.Delete(source, True) : Directory.Delete(target, True)
     End Sub
 End Class

@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 
 ''' <summary>The URL check, the update check and the Today window (issue 10).</summary>
 Public Class UrlCheckUpdateTests
-    Private Shared http As HttpListener
+    Private Shared http As HttpListener, Posted As String
 
     ''' <summary>Serves one fixed answer at an address (the URL check's by default) of this project's app.config.</summary>
     Private Shared Sub Serve(ByVal body As String, Optional ByVal key As String = "URLCheckUrl")
@@ -20,6 +20,7 @@ Public Class UrlCheckUpdateTests
                                 Try
                                     Do
                                         Dim c As HttpListenerContext = listener.GetContext()
+                                        Posted = New StreamReader(c.Request.InputStream).ReadToEnd()
                                         Dim data() As Byte = Encoding.UTF8.GetBytes(body)
                                         c.Response.ContentLength64 = data.Length ' as the services send: the client then keeps the connection
                                         c.Response.OutputStream.Write(data, 0, data.Length)
@@ -69,13 +70,15 @@ Public Class UrlCheckUpdateTests
 
     Private Shared Sub CheckListedCleanAndUnverified()
         Dim log As String = OpenLog()
-        Check("<response><in_database>true</in_database><verified>true</verified><phish_detail_page>http://x/detail</phish_detail_page></response>", "http://evil.example/")
+        Check("<response><in_database>true</in_database><verified>true</verified><phish_detail_page>http://x/detail</phish_detail_page></response>", "http://evil.example/~~~")
         Dim warning As frmURLCheckPositive = Nothing
         Assert.True(WaitFor(Function()
                                 warning = Application.OpenForms.OfType(Of frmURLCheckPositive).FirstOrDefault()
                                 Return warning IsNot Nothing
                             End Function))
         Assert.Equal("http://x/detail", warning.strURLMI)
+        ' Its Base64 form holds + and =, which the form-encoded field keeps.
+        Assert.Equal("http://evil.example/~~~", Encoding.UTF8.GetString(Convert.FromBase64String(Web.HttpUtility.ParseQueryString(Posted)("url"))))
         warning.Close()
 
         Check("<response><in_database>false</in_database></response>", "http://clean.example/")
@@ -104,10 +107,23 @@ Public Class UrlCheckUpdateTests
     Public Sub AnExeUpdateIsSavedInTheProgramsFolderBeforeSignIn()
         Dim m As MDMain = TestHost.Main()
         Serve("installer bytes", "UpdateUrl")
-        Dim f As frmUpdate = OnUi(Function() New frmUpdate(m, ConfigurationManager.AppSettings("UpdateUrl") & "Update.exe", "", False))
-        ' What "Download now" runs on its thread after its message.
-        f.GetType().GetMethod("DownloadUpdateFile2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
+        Dim download = Function(url As String) As String
+                           Dim f As frmUpdate = OnUi(Function() New frmUpdate(m, url, "", False))
+                           ' What "Download now" starts after its message.
+                           f.GetType().GetMethod("DownloadUpdateFile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
+                           Dim box As Form = Nothing
+                           Assert.True(WaitFor(Function()
+                                                   box = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.GetType().Name = "MessageBoxForm")
+                                                   Return box IsNot Nothing
+                                               End Function), url)
+                           box.Invoke(Sub() box.Close())
+                           Return CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+                       End Function
+        ' The file is saved; these bytes won't start, and that is reported.
+        Assert.StartsWith("The update could not be downloaded and started: ", download(ConfigurationManager.AppSettings("UpdateUrl") & "Update.exe"))
         Assert.Equal("installer bytes", File.ReadAllText(Path.Combine(CurrentUser.StorePath, "Update.exe")))
+        ' So is a download that fails.
+        Assert.StartsWith("The update could not be downloaded and started: ", download("http://127.0.0.1:1/Update.exe"))
     End Sub
 
     <Fact>
