@@ -211,7 +211,7 @@ Public Class FacebookIMWindow
         IsForeground = True
         If WaitingMessages Then
             WaitingMessages = False
-            mMain.FBChat.Messages.Acknowledge(Contact)
+            If mMain.FBChat IsNot Nothing Then mMain.FBChat.Messages.Acknowledge(Contact)
             FlashWindow(Me.Handle, False)
             tmrFlash.Stop()
         End If
@@ -923,7 +923,7 @@ Public Class FacebookIMWindow
         End Try
     End Sub
 
-    Private Sub History_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub History_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles History.KeyDown
         If e.KeyCode = Keys.Escape Then
             Close()
         Else
@@ -1076,8 +1076,6 @@ Public Class FacebookIMWindow
         End If
 
         If InputResize Then
-            SuspendLayout()
-
             ' Keeps the grip under the pointer. With a client height of 455 and the mouse at y
             ' 200, the height is 220, Input.Top becomes 213 and the grip band covers y 199 to 202.
             Dim newHeight As Long = Me.ClientRectangle.Height - Me.PointToClient(Control.MousePosition).Y - 35
@@ -1087,6 +1085,7 @@ Public Class FacebookIMWindow
             If newHeight < 90 Then newHeight = 90
 
             If Input.Height = newHeight Then Return
+            SuspendLayout()
             Input.SuspendLayout()
             Input.Height = CInt(newHeight)
 

@@ -72,7 +72,21 @@ Public Class FacebookBarTests
         Assert.True(w.History.SelectionFont.Bold)
         w.History.Select(text.IndexOf("under"), 5)
         Assert.True(w.History.SelectionFont.Underline)
-        w.Dispose()
+
+        ' Read later while signed out of chat: activating the window stops its flashing.
+        [Call](w, "FacebookIMWindow_Activated", w, EventArgs.Empty)
+        Assert.False(CType(w.GetType().GetProperty("tmrFlash", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(w), Timer).Enabled)
+        ' A drag of the input's grip that keeps its height leaves the form's layout running.
+        w.GetType().GetField("InputResize", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(w, True)
+        Cursor.Position = w.PointToScreen(New Drawing.Point(0, w.ClientSize.Height + 20))
+        [Call](w, "FacebookIMWindow_MouseMove", w, Nothing)
+        Dim laidOut As Boolean = False
+        AddHandler w.Layout, Sub() laidOut = True
+        w.PerformLayout()
+        Assert.True(laidOut)
+        ' Escape in the history closes the window.
+        [Call](w.History, "OnKeyDown", New KeyEventArgs(Keys.Escape))
+        Assert.True(w.IsDisposed)
     End Sub
 
     Private Shared Function Until(ByVal done As Func(Of Boolean)) As Boolean
