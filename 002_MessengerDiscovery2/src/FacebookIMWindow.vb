@@ -246,6 +246,10 @@ Public Class FacebookIMWindow
                 UserImage.Dispose()
                 UserImage = Nothing
             End If
+            BGImage.Dispose()
+            footerImage.Dispose()
+            ResizeImage.Dispose()
+            ResizeHighlightImage.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -300,6 +304,7 @@ Public Class FacebookIMWindow
 
         DrawRectLeft = New System.Drawing.Rectangle(0, Me.ClientRectangle.Height - 150, Me.ClientRectangle.Width, 150)
         g.FillRectangle(solidBrush, DrawRectLeft)
+        solidBrush.Dispose()
         ' These modes stay set for every later DrawImage in this handler, including the user
         ' picture and the frames.
         g.InterpolationMode = InterpolationMode.NearestNeighbor
@@ -505,7 +510,7 @@ Public Class FacebookIMWindow
                 If StartIndex < 0 Then Exit Do
                 EndIndex = textBox.Text.IndexOf("*", StartIndex + 1)
                 If EndIndex < 0 Then Exit Do
-                If (EndIndex - EndIndex) = 1 Then
+                If (EndIndex - StartIndex) = 1 Then
                     start = EndIndex
                     Continue Do
                 End If
@@ -547,7 +552,7 @@ Public Class FacebookIMWindow
                 If StartIndex < 0 Then Exit Do
                 EndIndex = textBox.Text.IndexOf("_", StartIndex + 1)
                 If EndIndex < 0 Then Exit Do
-                If (EndIndex - EndIndex) = 1 Then
+                If (EndIndex - StartIndex) = 1 Then
                     start = EndIndex
                     Continue Do
                 End If
@@ -641,9 +646,11 @@ Public Class FacebookIMWindow
 
         Select Case ID
             Case User_Small_Picture
+                If UserImage IsNot Nothing Then UserImage.Dispose()
                 UserImage = Me.ResourceManager.ImageFromURL(strUrl)
                 Me.Invalidate()
             Case Contact_Small_Picture
+                If ContactImage IsNot Nothing Then ContactImage.Dispose()
                 ContactImage = Me.ResourceManager.ImageFromURL(strUrl)
                 Me.Invalidate()
         End Select
@@ -873,13 +880,14 @@ Public Class FacebookIMWindow
                 Settings = CurrentUser.Settings.FacebookEmoticons And History.ShowsImages
             End If
 
+            Dim WordFont As New Font(Me.Font.Name, 10, FontStyle.Regular)
             For wordIndex As Integer = 0 To UBound(SingleWords)
                 If Settings And IsEmoticon(SingleWords(wordIndex)) Then
                     InsertEmoticon(History, SingleWords(wordIndex))
                 Else
-                    Me.AppendText(SingleWords(wordIndex), Color.Black, New Font(Me.Font.Name, 10, FontStyle.Regular), 0, 0)
+                    Me.AppendText(SingleWords(wordIndex), Color.Black, WordFont, 0, 0)
                 End If
-                If wordIndex <> UBound(SingleWords) Then Me.AppendText(" ", Color.Black, New Font(Me.Font.Name, 10, FontStyle.Regular), 0, 0)
+                If wordIndex <> UBound(SingleWords) Then Me.AppendText(" ", Color.Black, WordFont, 0, 0)
 
             Next
 
@@ -900,6 +908,7 @@ Public Class FacebookIMWindow
             LastWasReceived = Received
             LastWasSent = Not Received
         Catch ex As Exception
+            Me.History.EndUpdate()
         End Try
     End Sub
 

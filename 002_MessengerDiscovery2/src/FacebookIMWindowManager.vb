@@ -28,7 +28,8 @@ Public Class FacebookIMWindowManager
 
     Public Function OpenIMWindow(ByVal oContact As FacebookChat.FacebookContact) As FacebookIMWindow
         ' Find creates the window when none is open, so this shows either an existing or a new
-        ' one.
+        ' one; when creating it fails, nothing is shown.
+        If mMain.FBWindow.IMWindows.Find(oContact) Is Nothing Then Return Nothing
         If mMain.FBWindow.IMWindows.Find(oContact).WindowState = FormWindowState.Minimized Then mMain.FBWindow.IMWindows.Find(oContact).WindowState = FormWindowState.Normal
         mMain.FBWindow.IMWindows.Find(oContact).Show()
         mMain.FBWindow.IMWindows.Find(oContact).BringToFront()

@@ -383,9 +383,11 @@ Public Class FacebookWindow
 
             .DrawImage(BGImage, iDest, iSource, GraphicsUnit.Pixel)
 
-            .DrawLine(New Pen(Color.FromArgb(50, 0, 0, 0)), 0, 0, Me.Width, 0)
-            .DrawLine(New Pen(Color.FromArgb(20, 0, 0, 0)), 0, 1, Me.Width, 1)
-            .DrawLine(New Pen(Color.FromArgb(10, 0, 0, 0)), 0, 2, Me.Width, 2)
+            Using p0 As New Pen(Color.FromArgb(50, 0, 0, 0)), p1 As New Pen(Color.FromArgb(20, 0, 0, 0)), p2 As New Pen(Color.FromArgb(10, 0, 0, 0))
+                .DrawLine(p0, 0, 0, Me.Width, 0)
+                .DrawLine(p1, 0, 1, Me.Width, 1)
+                .DrawLine(p2, 0, 2, Me.Width, 2)
+            End Using
 
             ' The white area starts at Y 45, where Resize places ContactListView.
             .FillRectangle(Brushes.White, New RectangleF(0, 45, Me.Width, Me.Height - 45))
@@ -406,6 +408,7 @@ Public Class FacebookWindow
                 .DrawLine(p, 0, 0, 0, Me.Height)
                 .DrawLine(p, 0, Me.Height - 1, Me.Width - 1, Me.Height - 1)
                 .DrawLine(p, Me.Width - 1, 0, Me.Width - 1, Me.Height - 1)
+                p.Dispose()
 
                 iResizeEnd = 9
                 MDButton.X = Me.Width - MDButton.Width - 3
