@@ -211,7 +211,7 @@ Public Class FacebookIMWindow
         IsForeground = True
         If WaitingMessages Then
             WaitingMessages = False
-            mMain.FBChat.Messages.Acknowledge(Contact)
+            If mMain.FBChat IsNot Nothing Then mMain.FBChat.Messages.Acknowledge(Contact)
             FlashWindow(Me.Handle, False)
             tmrFlash.Stop()
         End If
@@ -246,6 +246,10 @@ Public Class FacebookIMWindow
                 UserImage.Dispose()
                 UserImage = Nothing
             End If
+            BGImage.Dispose()
+            footerImage.Dispose()
+            ResizeImage.Dispose()
+            ResizeHighlightImage.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -300,6 +304,7 @@ Public Class FacebookIMWindow
 
         DrawRectLeft = New System.Drawing.Rectangle(0, Me.ClientRectangle.Height - 150, Me.ClientRectangle.Width, 150)
         g.FillRectangle(solidBrush, DrawRectLeft)
+        solidBrush.Dispose()
         ' These modes stay set for every later DrawImage in this handler, including the user
         ' picture and the frames.
         g.InterpolationMode = InterpolationMode.NearestNeighbor
@@ -505,7 +510,7 @@ Public Class FacebookIMWindow
                 If StartIndex < 0 Then Exit Do
                 EndIndex = textBox.Text.IndexOf("*", StartIndex + 1)
                 If EndIndex < 0 Then Exit Do
-                If (EndIndex - EndIndex) = 1 Then
+                If (EndIndex - StartIndex) = 1 Then
                     start = EndIndex
                     Continue Do
                 End If
@@ -547,7 +552,7 @@ Public Class FacebookIMWindow
                 If StartIndex < 0 Then Exit Do
                 EndIndex = textBox.Text.IndexOf("_", StartIndex + 1)
                 If EndIndex < 0 Then Exit Do
-                If (EndIndex - EndIndex) = 1 Then
+                If (EndIndex - StartIndex) = 1 Then
                     start = EndIndex
                     Continue Do
                 End If
@@ -641,9 +646,11 @@ Public Class FacebookIMWindow
 
         Select Case ID
             Case User_Small_Picture
+                If UserImage IsNot Nothing Then UserImage.Dispose()
                 UserImage = Me.ResourceManager.ImageFromURL(strUrl)
                 Me.Invalidate()
             Case Contact_Small_Picture
+                If ContactImage IsNot Nothing Then ContactImage.Dispose()
                 ContactImage = Me.ResourceManager.ImageFromURL(strUrl)
                 Me.Invalidate()
         End Select
@@ -873,13 +880,14 @@ Public Class FacebookIMWindow
                 Settings = CurrentUser.Settings.FacebookEmoticons And History.ShowsImages
             End If
 
+            Dim WordFont As New Font(Me.Font.Name, 10, FontStyle.Regular)
             For wordIndex As Integer = 0 To UBound(SingleWords)
                 If Settings And IsEmoticon(SingleWords(wordIndex)) Then
                     InsertEmoticon(History, SingleWords(wordIndex))
                 Else
-                    Me.AppendText(SingleWords(wordIndex), Color.Black, New Font(Me.Font.Name, 10, FontStyle.Regular), 0, 0)
+                    Me.AppendText(SingleWords(wordIndex), Color.Black, WordFont, 0, 0)
                 End If
-                If wordIndex <> UBound(SingleWords) Then Me.AppendText(" ", Color.Black, New Font(Me.Font.Name, 10, FontStyle.Regular), 0, 0)
+                If wordIndex <> UBound(SingleWords) Then Me.AppendText(" ", Color.Black, WordFont, 0, 0)
 
             Next
 
@@ -900,6 +908,7 @@ Public Class FacebookIMWindow
             LastWasReceived = Received
             LastWasSent = Not Received
         Catch ex As Exception
+            Me.History.EndUpdate()
         End Try
     End Sub
 
@@ -923,7 +932,7 @@ Public Class FacebookIMWindow
         End Try
     End Sub
 
-    Private Sub History_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub History_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles History.KeyDown
         If e.KeyCode = Keys.Escape Then
             Close()
         Else
@@ -1076,8 +1085,6 @@ Public Class FacebookIMWindow
         End If
 
         If InputResize Then
-            SuspendLayout()
-
             ' Keeps the grip under the pointer. With a client height of 455 and the mouse at y
             ' 200, the height is 220, Input.Top becomes 213 and the grip band covers y 199 to 202.
             Dim newHeight As Long = Me.ClientRectangle.Height - Me.PointToClient(Control.MousePosition).Y - 35
@@ -1087,6 +1094,7 @@ Public Class FacebookIMWindow
             If newHeight < 90 Then newHeight = 90
 
             If Input.Height = newHeight Then Return
+            SuspendLayout()
             Input.SuspendLayout()
             Input.Height = CInt(newHeight)
 
