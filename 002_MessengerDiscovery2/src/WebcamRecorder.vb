@@ -119,8 +119,10 @@ Public Class WebcamRecorder
             temp2.Dispose()
             b.Dispose()
         Catch ex As Exception
-            blFailed = False
-            Me.Invoke(New MethodInvoker(AddressOf Begun))
+            ' This runs in the constructor, before the form has a handle, so the failure is
+            ' reported once the form is shown.
+            blFailed = True
+            AddHandler Me.Shown, AddressOf Begun
         End Try
     End Sub
 
@@ -140,15 +142,17 @@ Public Class WebcamRecorder
             BitBlt(hdc, 0, 0, Width, Height, WindowDC, sX, sY, &HCC0020)
 
             ' Returns a copy, and the caller owns it.
-            b = DirectCast(b.Clone, Bitmap)
+            Dim c As Bitmap = DirectCast(b.Clone, Bitmap)
 
             f.ReleaseHdc(hdc)
             g.Dispose()
             f.Dispose()
-            Return b
+            b.Dispose()
+            Return c
         Catch ex As Exception
-            ' A failed capture ends the recording loop.
+            ' A failed capture ends the recording loop and is reported by Begun.
             blStop = True
+            blFailed = True
             Me.Invoke(New MethodInvoker(AddressOf Begun))
             Return Nothing
         End Try
@@ -206,11 +210,15 @@ Public Class WebcamRecorder
 
         If String.IsNullOrEmpty(CurrentUser.Settings.WCRecordPath) Then CurrentUser.Settings.WCRecordPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\" & Language.Settings("MyWebcamRecording", "My Webcam Recordings")
 
-        ' Creation errors are ignored, and the AVI manager is still given the path.
+        ' Without its folder the AVI file cannot be written, so a creation error is reported and
+        ' ends the recording.
         If IO.Directory.Exists(CurrentUser.Settings.WCRecordPath) = False Then
             Try
                 IO.Directory.CreateDirectory(CurrentUser.Settings.WCRecordPath)
-            Catch ex As Exception : End Try
+            Catch ex As Exception
+                Me.Invoke(New MethodInvoker(Sub() MsgBox(ex.Message, MsgBoxStyle.Exclamation)))
+                Return
+            End Try
         End If
 
         ' The first free name wins: "<email> webcam recording.avi", then "#2", "#3" and so on.
@@ -237,8 +245,10 @@ Public Class WebcamRecorder
             ' as client coordinates.
             Dim b As Bitmap = WindowImage(SelectArea.Width, SelectArea.Height, SelectArea.X, SelectArea.Y, wdc)
             ' The first captured frame only creates the stream and sets its format; it is never
-            ' passed to AddFrame.
-            If Stream Is Nothing Then
+            ' passed to AddFrame. A failed capture returns Nothing: WindowImage has reported it
+            ' and set blStop, so the loop ends with the cleanup below.
+            If b Is Nothing Then
+            ElseIf Stream Is Nothing Then
 
                 Try
 
@@ -266,6 +276,7 @@ Public Class WebcamRecorder
                 ' blStop.
                 If Paused = False Then Stream.AddFrame(b)
             End If
+            If b IsNot Nothing Then b.Dispose()
             If IsAero() = False Then SetTopMostWindow(hWnd, False)
 
             ' Capture time adds to this delay, so the real frame rate is at most ten per second.
@@ -273,7 +284,7 @@ Public Class WebcamRecorder
         Loop
 
         ReleaseDC(hWnd, wdc)
-        Stream.Close()
+        If Stream IsNot Nothing Then Stream.Close()
 
         aviMgr.Close()
 

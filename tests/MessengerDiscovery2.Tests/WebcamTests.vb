@@ -19,9 +19,9 @@ Public Class WebcamTests
         Return New Rectangle(f("X"), f("Y"), f("Width"), f("Height"))
     End Function
 
-    Private Shared Function Open(Of T As Form)() As T
+    Private Shared Function Open(Of T As Form)(Optional ByVal match As Func(Of T, Boolean) = Nothing) As T
         For i As Integer = 1 To 100
-            Dim f As T = OnUi(Function() Application.OpenForms.OfType(Of T).FirstOrDefault())
+            Dim f As T = OnUi(Function() Application.OpenForms.OfType(Of T).FirstOrDefault(If(match, Function(x) True)))
             If f IsNot Nothing Then Return f
             Thread.Sleep(50)
         Next
@@ -75,6 +75,32 @@ Public Class WebcamTests
             OnUi(Sub() MessengerEvents.RaiseSignOut())
             Directory.Delete(Path.GetDirectoryName(UserSettings.Path.Replace("\", "/")), True)
             If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AFolderThatCannotBeMadeIsReportedAndNothingIsRecorded()
+        UiMain()
+        CurrentUser.Email = "cam-" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
+        OnUi(Sub() MessengerEvents.RaiseSignIn())
+        Dim blocker As String = Path.GetTempFileName()
+        Try
+            CurrentUser.Settings.WCRecordPath = Path.Combine(blocker, "rec") ' no folder can be made below a file
+            Dim rec As WebcamRecorder = OnUi(Function() Recorder(CurrentUser.Email))
+            OnUi(Sub()
+                     rec.Show()
+                     Mouse(rec, "Down", 10, 10)
+                     Mouse(rec, "Move", 50, 40)
+                     rec.btnRecord.PerformClick()
+                 End Sub)
+            Dim box As Form = Open(Of Form)(Function(f) f.GetType().Name = "MessageBoxForm")
+            OnUi(Sub() box.Close())
+            Assert.Empty(OnUi(Function() Application.OpenForms.OfType(Of WebcamRecorderRecording).ToArray()))
+            OnUi(Sub() rec.Close())
+        Finally
+            OnUi(Sub() MessengerEvents.RaiseSignOut())
+            Directory.Delete(Path.GetDirectoryName(UserSettings.Path.Replace("\", "/")), True)
+            File.Delete(blocker)
         End Try
     End Sub
 
