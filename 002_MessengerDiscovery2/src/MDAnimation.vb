@@ -32,12 +32,12 @@ Public Class MDAnimation
     Sub New(ByVal Parent As Form, ByVal ResourcePath As String, ByVal ResourceName As String, ByVal Frames As Integer, ByVal FPS As Integer)
         fParent = Parent
         szFilePath = MDMain.DataPath & "/" & ResourcePath & "/" & ResourceName & ".png"
-        ' Without the file, Image stays Nothing and Paint draws nothing.
-        If Not IO.File.Exists(szFilePath) Then Exit Sub
-        Image = Drawing.Image.FromFile(szFilePath)
         RedrawTimer = New Timer
         ' FPS must be above zero; 25 gives 40 ms, while 0 makes CInt throw an OverflowException.
         RedrawTimer.Interval = CInt(1000 / FPS)
+        ' Without the file, Image stays Nothing and Paint draws nothing.
+        If Not IO.File.Exists(szFilePath) Then Exit Sub
+        Image = Drawing.Image.FromFile(szFilePath)
         _Frames = Frames
         ' A 640-pixel strip with 8 frames gives 80-pixel frames.
         _Width = CInt(Image.Width / Frames)

@@ -126,6 +126,7 @@ Public Class MDLabel2
 
 
     Private Sub fParent_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles fParent.Click
+        If Not _Visible Then Exit Sub
         If Not MouseIsInMe(e) Then Exit Sub
         RaiseEvent Click(Me, e)
     End Sub
@@ -170,9 +171,11 @@ Public Class MDLabel2
                         g.DrawString(_Text, _Font, Brush, New Rectangle(drawRect.X + offsetX, drawRect.Y + offsetY, drawRect.Width, drawRect.Height), drawFormat)
                     Next
                 Next
+                Brush.Dispose()
             End If
             ' The real text is drawn last so it sits on top of the glow.
             g.DrawString(_Text, _Font, _Brush, drawRect, drawFormat)
+            drawFormat.Dispose()
 
         End If
     End Sub

@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Net.Sockets
 
@@ -48,5 +49,34 @@ Public Class StartTests
         Assert.EndsWith(vbCrLf & vbCrLf & "hello é", rebuilt)
         Assert.Contains("EF=U;", rebuilt)
         Assert.Equal("MSG bob@example.com Bob " & Encoding.UTF8.GetByteCount(rebuilt), m.PayloadHeader())
+    End Sub
+
+    <Fact>
+    Public Sub AnAnimationWhoseImageIsMissingCanBeShownAndHidden()
+        OnUi(Sub()
+                 Dim f As New Form
+                 Dim a As New MDAnimation(f, "Facebook", "missing", 6, 2)
+                 a.Visible = True
+                 a.Visible = False
+                 f.Dispose()
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AHiddenLabelTakesNoClick()
+        OnUi(Sub()
+                 Dim f As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(100, 100)}
+                 f.Show()
+                 Dim l As New MDLabel2(f, New Rectangle(0, 0, 200, 50), "x", f.Font, Brushes.Black)
+                 Dim clicks As Integer = 0
+                 AddHandler l.Click, Sub() clicks += 1
+                 Cursor.Position = f.PointToScreen(New Point(10, 10))
+                 Dim click As Action = Sub() GetType(Form).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0)})
+                 click()
+                 l.Visible = False
+                 click()
+                 f.Close()
+                 Assert.Equal(1, clicks)
+             End Sub)
     End Sub
 End Class
