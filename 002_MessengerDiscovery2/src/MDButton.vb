@@ -70,6 +70,7 @@ Public Class MDButton
         End Get
         Set(ByVal value As String)
             _strIcon = value
+            IconImage = Nothing
         End Set
     End Property
 
@@ -249,19 +250,21 @@ Public Class MDButton
                 newRect = New RectangleF(X + 30, Y, Width - 35, Height)
             End If
 
-            ' Bold glyphs run wider, so the box gains 4 px while hovered or pressed. _Font is
-            ' replaced on each paint and stays bold until a paint in another state.
+            ' Bold glyphs run wider, so the box gains 4 px while hovered or pressed. The styled
+            ' font is made for this paint only and disposed after it; _Font stays as set.
+            Dim paintFont As Font = _Font
             If _State = ButtonState.Hover And BoldOnMouseOver Then
                 newRect.Width += 4
-                _Font = New Font(_Font, FontStyle.Bold)
+                paintFont = New Font(_Font, FontStyle.Bold)
             ElseIf _State = ButtonState.Pressed And BoldOnMouseOver Then
                 newRect.Width += 4
-                _Font = New Font(_Font, FontStyle.Bold)
+                paintFont = New Font(_Font, FontStyle.Bold)
 
             ElseIf BoldOnMouseOver Then
-                _Font = New Font(_Font, FontStyle.Regular)
+                paintFont = New Font(_Font, FontStyle.Regular)
             End If
-            e.DrawString(Text, _Font, _Brush, newRect, drawFormat)
+            e.DrawString(Text, paintFont, _Brush, newRect, drawFormat)
+            If paintFont IsNot _Font Then paintFont.Dispose()
 
             drawFormat.Dispose()
 
@@ -315,7 +318,7 @@ Public Class MDButton
 
     Private Sub Invalidate()
         ' Only the button's own rectangle is repainted, not the whole host.
-        If Parent IsNot Nothing Then Parent.Invalidate(New Region(New Rectangle(X, Y, Width, Height)))
+        If Parent IsNot Nothing Then Parent.Invalidate(New Rectangle(X, Y, Width, Height))
     End Sub
 
     Private Function MouseIsInMe(ByVal e As MouseEventArgs) As Boolean

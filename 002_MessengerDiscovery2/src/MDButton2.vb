@@ -88,7 +88,8 @@ Public Class MDButton2
         Dim p As Point = fParent.PointToClient(System.Windows.Forms.Cursor.Position)
         If p.X >= X And p.X <= _Width + X AndAlso _
             p.Y >= Y And p.Y <= _Height + Y Then
-            Return True
+            ' Hidden buttons never report a hit.
+            Return _Visible
         End If
         Return False
     End Function
@@ -124,7 +125,8 @@ Public Class MDButton2
     End Sub
 
     Private Sub MouseUp()
-        ButtonState = State.Inactive
+        ' MouseUp runs only with the cursor over the button, so it shows the hover frame again.
+        ButtonState = State.Hover
         fParent.Invalidate()
     End Sub
 
