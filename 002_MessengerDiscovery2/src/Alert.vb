@@ -84,7 +84,7 @@ Partial Public Class Alert
 
             ' Get position
             Dim intPosition As Integer = 0
-            intPosition = CurrentUser.Settings.AlertPosition
+            If CurrentUser.Settings IsNot Nothing Then intPosition = CurrentUser.Settings.AlertPosition
 
             If blPosition = True Then
                 ' AlertPosition 1, 2 and 3 pick those corners; any other value gives bottom
@@ -183,9 +183,9 @@ Partial Public Class Alert
         Dim a As New AlertSettings
         Dim xmls As New System.Xml.Serialization.XmlSerializer(GetType(AlertSettings))
         Try
-            Dim fs As New System.IO.StreamReader(SkinXMLFile())
-            a = DirectCast(xmls.Deserialize(fs), AlertSettings)
-            fs.Close()
+            Using fs As New System.IO.StreamReader(SkinXMLFile())
+                a = DirectCast(xmls.Deserialize(fs), AlertSettings)
+            End Using
         Catch
 
         End Try
@@ -354,7 +354,8 @@ Partial Public Class Alert
             End With
 
             ' Show contact name or email
-            Dim intAlertShowContactBy As Integer = CurrentUser.Settings.AlertShowContactBy
+            Dim intAlertShowContactBy As Integer = 0
+            If CurrentUser.Settings IsNot Nothing Then intAlertShowContactBy = CurrentUser.Settings.AlertShowContactBy
             If Not Contact Is Nothing Then
                 ' A value of 0 shows the email; any other value shows the friendly name,
                 ' falling back to the email when it is empty.
@@ -391,6 +392,7 @@ Partial Public Class Alert
             textBrush.Dispose()
 
             strFormat.Dispose()
+            g.Dispose()
 
             ' Push the bitmap
             hBitmap = bBackground.GetHbitmap(Color.FromArgb(0))
@@ -419,6 +421,7 @@ Partial Public Class Alert
             Win32.UpdateLayeredWindow(Me.Handle, ScreenDC, ToPoint, Sz, hDC, FromPoint, 0, Blend, 2) ' ULW_ALPHA
 
         Catch ex As Exception
+            MsgBox("Exception on Alert.Redraw: " & ex.Message)
         Finally
             ' hBitmap stays IntPtr.Zero if drawing failed before GetHbitmap, so only the DCs
             ' are cleaned up in that case.
@@ -535,7 +538,7 @@ Partial Public Class Alert
     Private Sub Alert_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         tmrClose.Dispose()
         tmrClose.Interval = 15000
-        tmrClose.Interval = CurrentUser.Settings.AlertDuration * 1000
+        If CurrentUser.Settings IsNot Nothing Then tmrClose.Interval = CurrentUser.Settings.AlertDuration * 1000
         tmrClose.Start()
         ' Set only after the pin button was clicked on a pinned alert.
         If bCloseOnMouseOut Then mMain.PinnedContacts.UnPin(Contact)

@@ -58,7 +58,7 @@ Public Class Alerts
                 strSkin = CurrentUser.Settings.AlertSkin
             End If
 
-            Dim PlaySound As Boolean = CurrentUser.Settings.AlertSound
+            Dim PlaySound As Boolean = CurrentUser.Settings Is Nothing OrElse CurrentUser.Settings.AlertSound
 
             ' A contact with an open pop-up gets that pop-up updated and redrawn, so it takes no
             ' second slot.
