@@ -112,12 +112,14 @@ Public Class Alerts
             Dim strSkin As String = "Default"
 
             ' This path skips the pinned, blocked and filter checks.
-            If CurrentUser.Settings.NoAlertAway And CurrentUser.StatusCode = "AWY" Then Exit Sub
-            If CurrentUser.Settings.NoAlertBusy And CurrentUser.StatusCode = "BSY" Then Exit Sub
-            If CurrentUser.Settings.NoAlertAppearOffline And CurrentUser.StatusCode = "HDN" Then Exit Sub
-            strSkin = CurrentUser.Settings.AlertSkin
+            If CurrentUser.Settings IsNot Nothing Then
+                If CurrentUser.Settings.NoAlertAway And CurrentUser.StatusCode = "AWY" Then Exit Sub
+                If CurrentUser.Settings.NoAlertBusy And CurrentUser.StatusCode = "BSY" Then Exit Sub
+                If CurrentUser.Settings.NoAlertAppearOffline And CurrentUser.StatusCode = "HDN" Then Exit Sub
+                strSkin = CurrentUser.Settings.AlertSkin
+            End If
 
-            If CurrentUser.Settings.AlertStyle = 1 Then
+            If CurrentUser.Settings IsNot Nothing AndAlso CurrentUser.Settings.AlertStyle = 1 Then
                 WLMAPI.ShowNativeWLMAlert(strEvent, Contact)
             Else
 
