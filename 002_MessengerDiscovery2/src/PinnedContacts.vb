@@ -63,7 +63,7 @@ Public Class PinnedContacts
             If Not MDMain.Instance.CurrentContactsWindow Is Nothing Then
                 If MDMain.Instance.CurrentContactsWindow.IsDisposed = False Then
                     If MDMain.Instance.CurrentContactsWindow.SelectedContact.Email = strEmail Then
-                        MDMain.Instance.CurrentContactsWindow.ContactButton(3).Text = Language.Contacts("Pin", "Pin")
+                        MDMain.Instance.CurrentContactsWindow.ContactButton(3).Text = Language.Contacts("Unpin", "Unpin")
                     End If
                 End If
             End If
@@ -97,7 +97,7 @@ Public Class PinnedContacts
             If Not MDMain.Instance.CurrentContactsWindow Is Nothing Then
                 If MDMain.Instance.CurrentContactsWindow.IsDisposed = False Then
                     If MDMain.Instance.CurrentContactsWindow.SelectedContact.Email = Contact.Email Then
-                        MDMain.Instance.CurrentContactsWindow.ContactButton(3).Text = Language.Contacts("Unpin", "Unpin")
+                        MDMain.Instance.CurrentContactsWindow.ContactButton(3).Text = Language.Contacts("Pin", "Pin")
                     End If
                 End If
             End If

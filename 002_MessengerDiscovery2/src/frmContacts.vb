@@ -21,8 +21,7 @@ Public Class frmContacts
     Event UpdateContactData(ByVal Contact As Contact)
 
     Public Sub New()
-        ' Any exception while building the form is swallowed. The form then stays hidden, because
-        ' Visible is set to True only at the end.
+        ' Any exception while building the form reaches the caller.
         Try
             Me.InitializeComponent()
             Me.Visible = False
@@ -96,7 +95,7 @@ Public Class frmContacts
 
             Me.Visible = True
         Catch ex As Exception
-
+            Throw
         End Try
 
 
@@ -220,12 +219,10 @@ Public Class frmContacts
                 Me.MessengerVersion.Text = Language.Contacts("MessengerVersion", "Messenger version:")
 
                 'Messenger version
-                Dim MessengerVersion As Integer = Convert.ToInt32(Contact.ClientID / 268435456)
-                ' "/" yields a fractional value and Convert.ToInt32 rounds it to the nearest whole
-                ' number, with halves going to the even one, rather than truncating. ClientID
-                ' 805306368 is 3 × 268435456, so it maps to 3 and " 6.2". Half of 268435456 more
-                ' gives 3.5, which rounds to 4 and " 7.2". Anything outside 1 to 13 shows
-                ' "Unknown".
+                Dim MessengerVersion As Integer = CInt(Contact.ClientID \ 268435456)
+                ' The version is the top four bits; the capability bits below it are dropped.
+                ' ClientID 805306368 is 3 × 268435456, so it maps to 3 and " 6.2", as does any
+                ' ClientID up to the next multiple. Anything outside 1 to 13 shows "Unknown".
                 Select Case MessengerVersion
                     Case 1
                         Me.MessengerVersion.Text &= " 6.0"

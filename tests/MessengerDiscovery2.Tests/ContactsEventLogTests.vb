@@ -43,7 +43,7 @@ Public Class ContactsEventLogTests
         OnUi(Sub()
                  Dim kim As Contact = ContactHandler.Find("kim@example.com", True)
                  Dim lou As Contact = ContactHandler.Find("lou@example.com", True)
-                 kim.ClientID = 3L * 268435456
+                 kim.ClientID = 2L * 268435456
                  lou.ClientID = 7L * 268435456 \ 2
                  Dim w As New frmContacts
                  w.ShowContact("KIM@example.com")
@@ -52,10 +52,17 @@ Public Class ContactsEventLogTests
                      Pump(20)
                  Loop
                  Assert.Same(kim, w.SelectedContact)
-                 Assert.EndsWith(" 6.2", w.MessengerVersion.Text)
-                 ' 3.5 rounds to 4.
+                 Assert.EndsWith(" 6.1", w.MessengerVersion.Text)
+                 ' Pinning or unpinning the shown contact elsewhere (its alert) relabels the pin button.
+                 Helpers.CopyDirectory(MDMain.DataPath & "/Alert Skins/", Main().Alerts.AlertSkinsPath, True)
+                 Main().CurrentContactsWindow = w
+                 Main().PinnedContacts.Pin(kim.Email)
+                 Assert.Equal("Unpin", w.ContactButton(3).Text)
+                 Main().PinnedContacts.UnPin(kim)
+                 Assert.Equal("Pin", w.ContactButton(3).Text)
+                 ' The version is the top bits: 3.5 gives 3.
                  w.Contacts.Items.Cast(Of ListViewItem).Single(Function(i) i.Tag Is lou).Selected = True
-                 Assert.EndsWith(" 7.2", w.MessengerVersion.Text)
+                 Assert.EndsWith(" 6.2", w.MessengerVersion.Text)
                  Dim names() As String = Texts(w.Contacts, 0)
                  Assert.Equal(names.OrderBy(Function(n) n, StringComparer.CurrentCulture).ToArray(), names)
                  w.Contacts.Filter = "LOU@"
@@ -65,6 +72,14 @@ Public Class ContactsEventLogTests
                  Assert.DoesNotContain(w.Contacts.Items.Cast(Of ListViewItem), Function(i) i.Tag Is kim)
                  Assert.Contains(w.Contacts.Items.Cast(Of ListViewItem), Function(i) i.Tag Is lou)
                  w.Close()
+                 ' A window that cannot be built reports why.
+                 Dim art As String = MDMain.DataPath & "/Contacts/Background.png"
+                 IO.File.Move(art, art & ".x")
+                 Try
+                     Assert.ThrowsAny(Of Exception)(Function() New frmContacts)
+                 Finally
+                     IO.File.Move(art & ".x", art)
+                 End Try
              End Sub)
     End Sub
 End Class
