@@ -90,7 +90,7 @@ Public Class ContactListView
 
             If ParentProgress IsNot Nothing Then
                 ParentProgress.Visible = False
-                Controls.Remove(ParentProgress)
+                ParentProgress.Dispose()
                 ParentProgress = Nothing
             End If
 
@@ -221,17 +221,16 @@ Public Class ContactListView
                 Dim c As Contact = CType(item.Tag, Contact)
                 If c Is Nothing Then
                 ElseIf c.Email = Contact.Email Then
+                    Dim index As Integer = item.Index
                     item.Remove()
 
-                    If Me.Items(item.Index + 1) IsNot Nothing Then
-                        Me.Items(item.Index + 1).Selected = True
-                        Me.Items(item.Index + 1).EnsureVisible()
-                    ElseIf Me.Items(item.Index - 1) IsNot Nothing Then
-                        Me.Items(item.Index - 1).Selected = True
-                        Me.Items(item.Index - 1).EnsureVisible()
-                    Else
-                        Me.Items(0).Selected = True
-                        Me.Items(0).EnsureVisible()
+                    ' The next item has moved up into the removed one's place.
+                    If index < Me.Items.Count Then
+                        Me.Items(index).Selected = True
+                        Me.Items(index).EnsureVisible()
+                    ElseIf index > 0 Then
+                        Me.Items(index - 1).Selected = True
+                        Me.Items(index - 1).EnsureVisible()
                     End If
                 End If
             Next

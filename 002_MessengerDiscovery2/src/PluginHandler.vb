@@ -63,9 +63,9 @@ Class PluginHandler
                 Try
                     ' The settings file is the DLL path with "dll" swapped for "xml", e.g. Foo.dll
                     ' becomes Foo.xml. A missing or unreadable file leaves the defaults.
-                    Dim ConfigStream As New StreamReader(plugfile.FullName.Substring(0, plugfile.FullName.Length - 3) & "xml")
-                    curPlugin = CType(reader.Deserialize(ConfigStream), LoadedPlugin)
-                    ConfigStream.Close()
+                    Using ConfigStream As New StreamReader(plugfile.FullName.Substring(0, plugfile.FullName.Length - 3) & "xml")
+                        curPlugin = CType(reader.Deserialize(ConfigStream), LoadedPlugin)
+                    End Using
                 Catch ex As Exception
                 End Try
                 ' The actual location wins over any path stored in the XML.

@@ -200,7 +200,7 @@ End Class
             If strEmail.Length <= 0 Then Exit Sub
             For Each filter As String In AlertFilter
                 If filter.Length > 0 Then
-                    If filter.Contains(strEmail) Then
+                    If filter = strEmail Then
                         Exit Sub
                     End If
                 End If
