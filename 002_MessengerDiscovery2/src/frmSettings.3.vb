@@ -58,9 +58,10 @@ Partial Public Class frmSettings
             ' entries as the largest sub-tab index in any category.
             TabButton(intSubCategory).IsSelected = True
             LoadSubCategoryButtonLanguage()
-            ResumeLayout()
         Catch ex As Exception
             MsgBox("Show settings error " & ex.Message)
+        Finally
+            ResumeLayout()
         End Try
     End Sub
 

@@ -100,7 +100,7 @@ Partial Public Class frmSettings
                         End If
                     Next
                 End If
-                If Me.PinnedContacts.AsyncLoading = False Then
+                If Me.AlertFilter.AsyncLoading = False Then
                     .AlertFilter = Me.AlertFilter.ArrayListFromCheck()
                 End If
                 .AlertPosition = AlertPosition
@@ -239,12 +239,13 @@ Partial Public Class frmSettings
         Try
 
             ' LoadingSettings stays True while controls are filled from stored values and is reset
-            ' after the Try.
+            ' when the load ends.
             LoadingSettings = True
 
             Dim cus As CurrentUserSettings = CurrentUser.Settings
             Dim generalSettings As MessengerDiscovery2Core.GeneralSettings = MessengerDiscovery2Core.Settings.values
             If cus Is Nothing Or generalSettings Is Nothing Then
+                LoadingSettings = False
                 Exit Sub
             End If
             LanguageSelection.Items.Clear()
@@ -348,10 +349,10 @@ Partial Public Class frmSettings
                 End If
             Next
             ' bInhibit is raised only while the initial skin check is set. With no skin folders at
-            ' all, Items(0) throws and the Catch ends the load there.
+            ' all, no skin is checked.
             bInhibit = True
             If selectedItem Is Nothing Then
-                AlertSkin.Items(0).Checked = True
+                If AlertSkin.Items.Count > 0 Then AlertSkin.Items(0).Checked = True
             Else
                 selectedItem.Checked = True
                 selectedItem.Selected = True

@@ -87,7 +87,7 @@ Partial Public Class frmSettings
 
         For i As Integer = 0 To UBound(Me.TabButton)
             Me.TabButton(i) = New MDButton(Me, "Settings", "SubCategory", New Font(Me.Font.Name, 8), New SolidBrush(Color.Black))
-            Me.TabButton(i).Text = Language.Settings("SubCategory_" & (Me.Category * i).ToString, "test")
+            Me.TabButton(i).Text = Language.Settings("SubCategory_" & ((Me.Category * 4) + i).ToString, "test")
             Me.TabButton(i)._Index = i
             ' Tabs are 104 pixels apart, so the fourth one (i = 3) starts at X = 486.
             Me.TabButton(i).X = 174 + (i * 104)

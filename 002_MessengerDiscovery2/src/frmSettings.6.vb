@@ -65,7 +65,11 @@ Partial Public Class frmSettings
                 If trig Is Nothing Then Exit Sub
                 ' Only an enabled plugin with a loaded instance can be configured.
                 If trig.Enabled And Not trig.PlugIn Is Nothing Then
-                    trig.PlugIn.Configure()
+                    Try
+                        trig.PlugIn.Configure()
+                    Catch ex As Exception
+                        MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+                    End Try
                 End If
             End If
         Catch ex As Exception
@@ -306,12 +310,11 @@ Partial Public Class frmSettings
             If AlertSkin.SelectedItems.Count = 0 Then Exit Sub
             ' AlertSkinsPath must end with a path separator, because the skin name is appended
             ' directly.
-            Dim FStream As New System.IO.FileStream(MDMain.Instance.Alerts.AlertSkinsPath & AlertSkin.SelectedItems(0).Text & "\preview.png", IO.FileMode.Open, IO.FileAccess.Read)
-            ' If preview.png is missing or unreadable, the error is swallowed, the previous image
-            ' stays and the label is not changed.
-            AlertSkinPreview.Image = Image.FromStream(FStream)
-            FStream.Close()
-            FStream.Dispose()
+            Using FStream As New System.IO.FileStream(MDMain.Instance.Alerts.AlertSkinsPath & AlertSkin.SelectedItems(0).Text & "\preview.png", IO.FileMode.Open, IO.FileAccess.Read)
+                ' If preview.png is missing or unreadable, the error is swallowed, the previous image
+                ' stays and the label is not changed.
+                AlertSkinPreview.Image = Image.FromStream(FStream)
+            End Using
             AlertSkinPreviewLabel.Visible = True
         Catch ex As Exception
 
@@ -435,7 +438,7 @@ Public Class RegistrySettings
   Public Shared Sub SaveDWORD(ByVal strValueName As String, ByRef lData As Integer)
     Try
       ' The key is created first, because OpenSubKey returns Nothing for a missing key.
-      Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Jon Example\MessengerDiscovery 2")
+      Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Jon Example\MessengerDiscovery 2").Close()
       Dim MyKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Jon Example\MessengerDiscovery 2", True)
       ' An Integer is stored as a registry DWORD. Any failure is swallowed and the caller gets no
       ' signal.
@@ -466,8 +469,10 @@ Public Class RegistrySettings
     Dim MyKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser
     MyKey = MyKey.OpenSubKey("Software\Jon Example\MessengerDiscovery 2")
     If MyKey Is Nothing Then Return 0
-    If IsNumeric(MyKey.GetValue(strValueName)) = True Then
-      Return CInt(MyKey.GetValue(strValueName))
+    Dim value As Object = MyKey.GetValue(strValueName)
+    MyKey.Close()
+    If IsNumeric(value) = True Then
+      Return CInt(value)
     End If
     Return 0
   End Function
@@ -481,13 +486,13 @@ Public Class RegistrySettings
         PerAccount = False
       End If
       If Not PerAccount Then
-        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Jon Example\MessengerDiscovery 2")
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Jon Example\MessengerDiscovery 2").Close()
         Dim MyKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Jon Example\MessengerDiscovery 2", True)
         MyKey.SetValue(strSettingName, value)
         MyKey.Close()
       Else
         ' Adds/gets to and from a section for a user account.
-        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Jon Example\MessengerDiscovery 2\" & CurrentUser.Email)
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Jon Example\MessengerDiscovery 2\" & CurrentUser.Email).Close()
         Dim MyKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Jon Example\MessengerDiscovery 2\" & CurrentUser.Email, True)
         MyKey.SetValue(strSettingName, value)
         MyKey.Close()
@@ -527,9 +532,9 @@ Public Class RegistrySettings
     Public Shared Function GetWLMColourIgnore(ByVal email As String) As System.Drawing.Color
         Dim Colour As Long = &HFFDEB13A, MyKey As Microsoft.Win32.RegistryKey
         Dim WLMColour As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml("#3AB1DE") 'MD default color
-        If email Is Nothing Then Exit Function
+        If email Is Nothing Then Return WLMColour
         MyKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\MSNMessenger\PerPassportSettings\" & Helpers.getUserId(email), True)
-        If MyKey Is Nothing Then Exit Function
+        If MyKey Is Nothing Then Return WLMColour
 
         If Not (MyKey.GetValue("MainWndLastColor") Is Nothing) Then _
                 Colour = CLng(MyKey.GetValue("MainWndLastColor"))
@@ -577,7 +582,7 @@ Public Class RegistrySettings
       GetString = CStr(MyKey2.GetValue(strKey))
       ' Makes the value read-once: it is removed after being returned.
       If blDeleteAfterUse Then
-        MyKey2.DeleteValue(strKey)
+        MyKey2.DeleteValue(strKey, False)
       End If
       MyKey2.Close()
       MyKey.Close()

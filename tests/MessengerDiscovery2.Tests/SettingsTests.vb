@@ -91,6 +91,19 @@ Public Class SettingsTests
         Next
         Assert.Equal({"/tmp/log.txt", "/tmp/cam", "%", "Al", "Caption", "a@b.c", "pw", "Blue"}, {back.EventLogFilePath, back.WCRecordPath, back.CommandPrefix, back.ChatName, back.CLCaption, back.FBEmail, back.FBPassword, back.AlertSkin})
         Assert.Equal({3, 1, 1, 1, 2, 7, 200, 2}, {back.SignInOffline, back.ShowContactBy, back.AlertShowContactBy, back.AlertStyle, back.AlertPosition, back.AlertDuration, back.FBContactRefresh, back.FBSounds})
+        Assert.Equal(RegistrySettings.GetWLMColour("settings@example.com"), RegistrySettings.GetWLMColourIgnore("settings@example.com"))
+        ' A save once the pinned list has loaded, while the alert filter list still loads, keeps the filter.
+        CurrentUser.Settings.AlertFilter.Add("amy@example.com")
+        f = New frmSettings
+        Dim pinned As ContactListView = GetType(frmSettings).GetProperty("PinnedContacts", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+        Dim saved As Boolean = False
+        AddHandler pinned.FinishedLoading, Sub()
+                                               f.SaveSettings()
+                                               saved = True
+                                           End Sub
+        Do Until saved : Pump(20) : Loop
+        f.Close()
+        Assert.Equal({"amy@example.com"}, CurrentUser.Settings.AlertFilter)
     End Sub
 
     <Fact>
