@@ -72,13 +72,14 @@ Public Class ContactsEventLogTests
                  Assert.DoesNotContain(w.Contacts.Items.Cast(Of ListViewItem), Function(i) i.Tag Is kim)
                  Assert.Contains(w.Contacts.Items.Cast(Of ListViewItem), Function(i) i.Tag Is lou)
                  w.Close()
-                 ' A window that cannot be built reports why.
-                 Dim art As String = MDMain.DataPath & "/Contacts/Background.png"
-                 IO.File.Move(art, art & ".x")
+                 ' A window that cannot be built (here the messenger's colour is unreadable) reports why.
+                 CurrentUser.Email = "me@example.com"
+                 Dim key As String = "Software\Microsoft\MSNMessenger\PerPassportSettings\" & Helpers.getUserId(CurrentUser.Email)
+                 Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key).SetValue("MainWndLastColor", "blue")
                  Try
                      Assert.ThrowsAny(Of Exception)(Function() New frmContacts)
                  Finally
-                     IO.File.Move(art & ".x", art)
+                     Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(key)
                  End Try
              End Sub)
     End Sub
