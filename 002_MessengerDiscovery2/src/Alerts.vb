@@ -94,7 +94,7 @@ Public Class Alerts
             Next
 
         Catch ex As Exception
-
+            MsgBox("Exception on Alerts.ShowAlert: " & ex.Message)
         End Try
     End Sub
 
