@@ -746,12 +746,14 @@ namespace FacebookChat
                 {
                     search = "<";
                     // This steps back to the '<' that opens the tag, so the value attribute is
-                    // found even when it comes before name="post_form_id" in the tag.
+                    // found even when it comes before name="post_form_id" in the tag; it must
+                    // stand before the tag's end.
                     index = resStr.LastIndexOf(search, index);
+                    int tagEnd = resStr.IndexOf('>', index);
                     search = " value=\"";
                     index = resStr.IndexOf(search, index);
                     int endIndex = -1;
-                    if (index > -1)
+                    if (index > -1 && index < tagEnd)
                     {
                         index += search.Length;
                         endIndex = resStr.IndexOf('\"', index);

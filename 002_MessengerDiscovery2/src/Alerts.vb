@@ -153,7 +153,7 @@ Public Class Alerts
                 Next
             End If
         Catch ex As Exception
-
+            MsgBox("Exception on Alerts.ShowFacebookAlert: " & ex.Message)
         End Try
     End Sub
     Private Sub AlertClose(ByVal Alert As Alert)

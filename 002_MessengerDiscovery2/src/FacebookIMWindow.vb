@@ -909,6 +909,7 @@ Public Class FacebookIMWindow
             LastWasSent = Not Received
         Catch ex As Exception
             Me.History.EndUpdate()
+            MsgBox("Add message exception: " & ex.Message & vbNewLine & ex.StackTrace)
         End Try
     End Sub
 

@@ -21,8 +21,9 @@ Public Class FacebookIMWindowManager
             Windows.Add(NewW)
             Return NewW
         Catch ex As Exception
+            MsgBox("Exception on FacebookIMWindowManager.Find: " & ex.Message)
         End Try
-        ' Reached only when the search or creation throws, so callers may get Nothing.
+        ' Reached only when the search or creation throws. The error is shown, and callers get Nothing.
         Return Nothing
     End Function
 

@@ -720,7 +720,10 @@ SkipCheck:
             Dim d As New DS_MessageReceived(AddressOf MessageReceived)
             Me.Invoke(d, New Object() {message})
         Else
-            With IMWindows.Find(message.From)
+            ' Find returns Nothing when it could not make the window, and has shown why.
+            Dim imWindow As FacebookIMWindow = IMWindows.Find(message.From)
+            If imWindow Is Nothing Then Exit Sub
+            With imWindow
                 .MessageReceived(message)
             End With
         End If
@@ -926,7 +929,10 @@ SkipCheck:
             Dim d As New DS_TypingContact(AddressOf TypingContact)
             Me.Invoke(d, New Object() {Contact, Typing})
         Else
-            With IMWindows.Find(Contact)
+            ' Find returns Nothing when it could not make the window, and has shown why.
+            Dim imWindow As FacebookIMWindow = IMWindows.Find(Contact)
+            If imWindow Is Nothing Then Exit Sub
+            With imWindow
                 .ContactTyping(Typing)
             End With
         End If
@@ -1005,7 +1011,10 @@ SkipCheck:
             Dim d As New DS_MessageFailed(AddressOf FBChat_MessageFailed)
             Me.Invoke(d, New Object() {message, reason})
         Else
-            With IMWindows.Find(message.To)
+            ' Find returns Nothing when it could not make the window, and has shown why.
+            Dim imWindow As FacebookIMWindow = IMWindows.Find(message.To)
+            If imWindow Is Nothing Then Exit Sub
+            With imWindow
                 .MessageFailed(message)
             End With
         End If

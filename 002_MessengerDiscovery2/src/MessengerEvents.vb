@@ -428,8 +428,8 @@ Public Class MessengerEvents
 
 
     ''' <summary>
-    ''' There is no Try here, so a failing format or alert reaches the caller and
-    ''' ContactPropertyChange is not raised.
+    ''' A music format that can't be filled is skipped and ContactPropertyChange is still raised.
+    ''' Any other failing format or alert reaches the caller and ContactPropertyChange is not raised.
     ''' </summary>
     Public Shared Sub Event_ContactPropertyChange(ByVal Connection As WLMConnection, ByVal Contact As Contact, ByVal ContactProperty As ContactProperty)
         If Contact.Email = CurrentUser.Email Then Exit Sub
