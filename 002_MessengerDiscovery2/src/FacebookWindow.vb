@@ -722,10 +722,7 @@ SkipCheck:
         Else
             ' Find returns Nothing when it could not make the window, and has shown why.
             Dim imWindow As FacebookIMWindow = IMWindows.Find(message.From)
-            If imWindow Is Nothing Then Exit Sub
-            With imWindow
-                .MessageReceived(message)
-            End With
+            If imWindow IsNot Nothing Then imWindow.MessageReceived(message)
         End If
     End Sub
 
@@ -931,10 +928,7 @@ SkipCheck:
         Else
             ' Find returns Nothing when it could not make the window, and has shown why.
             Dim imWindow As FacebookIMWindow = IMWindows.Find(Contact)
-            If imWindow Is Nothing Then Exit Sub
-            With imWindow
-                .ContactTyping(Typing)
-            End With
+            If imWindow IsNot Nothing Then imWindow.ContactTyping(Typing)
         End If
     End Sub
 
@@ -1013,10 +1007,7 @@ SkipCheck:
         Else
             ' Find returns Nothing when it could not make the window, and has shown why.
             Dim imWindow As FacebookIMWindow = IMWindows.Find(message.To)
-            If imWindow Is Nothing Then Exit Sub
-            With imWindow
-                .MessageFailed(message)
-            End With
+            If imWindow IsNot Nothing Then imWindow.MessageFailed(message)
         End If
     End Sub
 
