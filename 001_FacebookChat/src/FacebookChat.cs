@@ -22,7 +22,7 @@ namespace FacebookChat
             PasswordAccepted
         }
 
-        private enum PostFormIDREsult
+        private enum PostFormIDResult
         {
             UnknownError,
             Maintenance,
@@ -34,7 +34,6 @@ namespace FacebookChat
         public readonly FacebookUser User = new FacebookUser();
 
         public FacebookChat(string Email, string Password)
-            : base()
         {
             Contacts = new FacebookContacts(this);
             Messages = new FacebookMessages(this);
@@ -54,11 +53,11 @@ namespace FacebookChat
         {
             add
             {
-                eLogInProgress = (LogInProgressHandler)System.Delegate.Combine(eLogInProgress, value);
+                eLogInProgress += value;
             }
             remove
             {
-                eLogInProgress = (LogInProgressHandler)System.Delegate.Remove(eLogInProgress, value);
+                eLogInProgress -= value;
             }
         }
 
@@ -68,11 +67,11 @@ namespace FacebookChat
         {
             add
             {
-                eMessageReceived = (MessageReceivedHandler)System.Delegate.Combine(eMessageReceived, value);
+                eMessageReceived += value;
             }
             remove
             {
-                eMessageReceived = (MessageReceivedHandler)System.Delegate.Remove(eMessageReceived, value);
+                eMessageReceived -= value;
             }
         }
 
@@ -82,11 +81,11 @@ namespace FacebookChat
         {
             add
             {
-                eProfileUpdated = (ProfileUpdatedHandler)System.Delegate.Combine(eProfileUpdated, value);
+                eProfileUpdated += value;
             }
             remove
             {
-                eProfileUpdated = (ProfileUpdatedHandler)System.Delegate.Remove(eProfileUpdated, value);
+                eProfileUpdated -= value;
             }
         }
 
@@ -96,11 +95,11 @@ namespace FacebookChat
         {
             add
             {
-                eMessageFailed = (MessageFailedHandler)System.Delegate.Combine(eMessageFailed, value);
+                eMessageFailed += value;
             }
             remove
             {
-                eMessageFailed = (MessageFailedHandler)System.Delegate.Remove(eMessageFailed, value);
+                eMessageFailed -= value;
             }
         }
 
@@ -110,11 +109,11 @@ namespace FacebookChat
         {
             add
             {
-                eMessageSent = (MessageSentHandler)System.Delegate.Combine(eMessageSent, value);
+                eMessageSent += value;
             }
             remove
             {
-                eMessageSent = (MessageSentHandler)System.Delegate.Remove(eMessageSent, value);
+                eMessageSent -= value;
             }
         }
 
@@ -124,11 +123,11 @@ namespace FacebookChat
         {
             add
             {
-                eTypingContact = (TypingContactHandler)System.Delegate.Combine(eTypingContact, value);
+                eTypingContact += value;
             }
             remove
             {
-                eTypingContact = (TypingContactHandler)System.Delegate.Remove(eTypingContact, value);
+                eTypingContact -= value;
             }
         }
 
@@ -138,11 +137,11 @@ namespace FacebookChat
         {
             add
             {
-                eLoggedOut = (LoggedOutHandler)System.Delegate.Combine(eLoggedOut, value);
+                eLoggedOut += value;
             }
             remove
             {
-                eLoggedOut = (LoggedOutHandler)System.Delegate.Remove(eLoggedOut, value);
+                eLoggedOut -= value;
             }
         }
 
@@ -152,11 +151,11 @@ namespace FacebookChat
         {
             add
             {
-                eStatusMessageUpdateFailed = (StatusMessageUpdateFailedHandler)System.Delegate.Combine(eStatusMessageUpdateFailed, value);
+                eStatusMessageUpdateFailed += value;
             }
             remove
             {
-                eStatusMessageUpdateFailed = (StatusMessageUpdateFailedHandler)System.Delegate.Remove(eStatusMessageUpdateFailed, value);
+                eStatusMessageUpdateFailed -= value;
             }
         }
 
@@ -166,11 +165,11 @@ namespace FacebookChat
         {
             add
             {
-                eStatusMessageUpdateSucceeded = (StatusMessageUpdateSucceededHandler)System.Delegate.Combine(eStatusMessageUpdateSucceeded, value);
+                eStatusMessageUpdateSucceeded += value;
             }
             remove
             {
-                eStatusMessageUpdateSucceeded = (StatusMessageUpdateSucceededHandler)System.Delegate.Remove(eStatusMessageUpdateSucceeded, value);
+                eStatusMessageUpdateSucceeded -= value;
             }
         }
 
@@ -180,11 +179,11 @@ namespace FacebookChat
         {
             add
             {
-                eContactStatusChangeBegin = (ContactStatusChangeBeginHandler)System.Delegate.Combine(eContactStatusChangeBegin, value);
+                eContactStatusChangeBegin += value;
             }
             remove
             {
-                eContactStatusChangeBegin = (ContactStatusChangeBeginHandler)System.Delegate.Remove(eContactStatusChangeBegin, value);
+                eContactStatusChangeBegin -= value;
             }
         }
 
@@ -194,11 +193,11 @@ namespace FacebookChat
         {
             add
             {
-                eContactStatusChange = (ContactStatusChangeHandler)System.Delegate.Combine(eContactStatusChange, value);
+                eContactStatusChange += value;
             }
             remove
             {
-                eContactStatusChange = (ContactStatusChangeHandler)System.Delegate.Remove(eContactStatusChange, value);
+                eContactStatusChange -= value;
             }
         }
 
@@ -208,11 +207,11 @@ namespace FacebookChat
         {
             add
             {
-                eContactStatusChangeFinish = (ContactStatusChangeFinishHandler)System.Delegate.Combine(eContactStatusChangeFinish, value);
+                eContactStatusChangeFinish += value;
             }
             remove
             {
-                eContactStatusChangeFinish = (ContactStatusChangeFinishHandler)System.Delegate.Remove(eContactStatusChangeFinish, value);
+                eContactStatusChangeFinish -= value;
             }
         }
 
@@ -222,11 +221,11 @@ namespace FacebookChat
         {
             add
             {
-                eMessageHistoryReceived = (MessageHistoryReceivedHandler)System.Delegate.Combine(eMessageHistoryReceived, value);
+                eMessageHistoryReceived += value;
             }
             remove
             {
-                eMessageHistoryReceived = (MessageHistoryReceivedHandler)System.Delegate.Remove(eMessageHistoryReceived, value);
+                eMessageHistoryReceived -= value;
             }
         }
 
@@ -236,11 +235,11 @@ namespace FacebookChat
         {
             add
             {
-                eContactWallAvailable = (ContactWallAvailableHandler)System.Delegate.Combine(eContactWallAvailable, value);
+                eContactWallAvailable += value;
             }
             remove
             {
-                eContactWallAvailable = (ContactWallAvailableHandler)System.Delegate.Remove(eContactWallAvailable, value);
+                eContactWallAvailable -= value;
             }
         }
 
@@ -250,11 +249,11 @@ namespace FacebookChat
         {
             add
             {
-                eContactInfoAvailable = (ContactInfoAvailableHandler)System.Delegate.Combine(eContactInfoAvailable, value);
+                eContactInfoAvailable += value;
             }
             remove
             {
-                eContactInfoAvailable = (ContactInfoAvailableHandler)System.Delegate.Remove(eContactInfoAvailable, value);
+                eContactInfoAvailable -= value;
             }
         }
 
@@ -388,8 +387,8 @@ namespace FacebookChat
         }
 
         public int ContactLoadingInterval = 50;
-        private System.Threading.Thread FacebookThread;
-        private System.Threading.Thread MessageThread;
+        private Thread FacebookThread;
+        private Thread MessageThread;
         internal bool CancelMessageCheck = false;
         private bool _initialProfile = true;
         internal bool CancelFacebook = false;
@@ -478,9 +477,9 @@ namespace FacebookChat
             // values. UnknownError is retried once. Succeeded falls through to the profile step.
             switch (GetPostFormID())
             {
-                case PostFormIDREsult.UnknownError:
+                case PostFormIDResult.UnknownError:
                     { // try again
-                        if (GetPostFormID() != PostFormIDREsult.Succeeded)
+                        if (GetPostFormID() != PostFormIDResult.Succeeded)
                         {
                             ErrorMessage = "Get post form ID failed.";
                             UpdateLogInProgress(ELogInProgress.LogInFailed);
@@ -488,7 +487,7 @@ namespace FacebookChat
                         }
                     }
                     break;
-                case PostFormIDREsult.Maintenance:
+                case PostFormIDResult.Maintenance:
                     UpdateLogInProgress(ELogInProgress.Maintenance);
                     return;
             }
@@ -550,7 +549,7 @@ namespace FacebookChat
                 // Each pass sleeps one second, so ContactLoadingInterval is measured in seconds.
                 // With the default of 50, contacts reload about every 50 s. The profile is
                 // refetched on every 5th reload, so about every 250 s.
-                System.Threading.Thread.Sleep(1000);
+                Thread.Sleep(1000);
                 // The cancel flag is read once per second, so Logout can take up to about a second
                 // to stop this loop, plus the time of any request already running.
                 if (CancelFacebook)
@@ -721,7 +720,7 @@ namespace FacebookChat
             JSONErrorMessage = null;
             return false;
         }
-        private PostFormIDREsult GetPostFormID()
+        private PostFormIDResult GetPostFormID()
         {
             try
             {
@@ -733,7 +732,7 @@ namespace FacebookChat
                 // Maintenance is detected only by this exact script text. Any other wording falls
                 // through to the form ID scan.
                 if (resStr.Contains("presence.shutdown(false, \"Chat is down for maintenance at this time.\")"))
-                    return PostFormIDREsult.Maintenance;
+                    return PostFormIDResult.Maintenance;
 
                 // Dtsg is taken before the form ID scan. It is therefore overwritten even when
                 // this method goes on to return UnknownError.
@@ -763,22 +762,22 @@ namespace FacebookChat
                     else
                     {
                         ErrorMessageExtended = "Post form was unabled to be extracted. Response:" + resStr;
-                        return PostFormIDREsult.UnknownError;
+                        return PostFormIDResult.UnknownError;
                     }
                 }
                 else
                 {
                     ErrorMessageExtended = "Post form was unabled to be extracted. Response:" + resStr;
-                    return PostFormIDREsult.UnknownError;
+                    return PostFormIDResult.UnknownError;
                 }
                 ErrorMessage = null;
                 ErrorMessageExtended = null;
-                return PostFormIDREsult.Succeeded;
+                return PostFormIDResult.Succeeded;
             }
             catch (Exception e)
             {
                 ErrorMessageExtended = "Exception: " + e.Message + "\r\n\r\n" + e.StackTrace.ToString();
-                return PostFormIDREsult.UnknownError;
+                return PostFormIDResult.UnknownError;
             }
         }
         private bool GetProfile()
@@ -1001,21 +1000,21 @@ namespace FacebookChat
                     string resStr = sr.ReadToEnd();
                     sr.Close();
 
-                    // If <head> is present but </head> is not, headOlny holds the whole rest of
+                    // If <head> is present but </head> is not, headOnly holds the whole rest of
                     // the page from <head> on. If <head> is absent, it stays empty.
-                    string headOlny = string.Empty;
+                    string headOnly = string.Empty;
                     string str = "<head>";
                     int index;
 
                     index = resStr.IndexOf(str);
                     if (index > 0)
                     {
-                        headOlny = resStr.Substring(index);
+                        headOnly = resStr.Substring(index);
                         str = "</head>";
 
-                        index = headOlny.IndexOf(str);
+                        index = headOnly.IndexOf(str);
                         if (index > 0)
-                            headOlny = headOlny.Substring(0, index + str.Length);
+                            headOnly = headOnly.Substring(0, index + str.Length);
                     }
 
                     str = "<ul class=\"LStreamView\">";
@@ -1039,7 +1038,7 @@ namespace FacebookChat
                     // The wrapper reopens the list that the cut removed and closes it after the
                     // last story.
                     resStr = "<body class=\"LProfileView\"><ul class=\"LStreamView\">\r\n" + resStr + "</ul></body>";
-                    RaiseContactWallAvailable(id, headOlny, resStr);
+                    RaiseContactWallAvailable(id, headOnly, resStr);
                 }
                 catch
                 {
@@ -1069,19 +1068,19 @@ namespace FacebookChat
                     string resStr = sr.ReadToEnd();
                     sr.Close();
 
-                    string headOlny = string.Empty;
+                    string headOnly = string.Empty;
                     string str = "<head>";
                     int index;
 
                     index = resStr.IndexOf(str);
                     if (index > 0)
                     {
-                        headOlny = resStr.Substring(index);
+                        headOnly = resStr.Substring(index);
                         str = "</head>";
 
-                        index = headOlny.IndexOf(str);
+                        index = headOnly.IndexOf(str);
                         if (index > 0)
-                            headOlny = headOlny.Substring(0, index + str.Length);
+                            headOnly = headOnly.Substring(0, index + str.Length);
                     }
 
                     str = "<div class=\"LProfileInfoPane\">";
@@ -1103,7 +1102,7 @@ namespace FacebookChat
                     }
                     // If the info pane is not found, the full page is wrapped. Either way the
                     // event fires with whatever was fetched.
-                    RaiseContactInfoAvailable(id, headOlny, "<body><div id=\"contentWrapper\">" + resStr + "</div></body>");
+                    RaiseContactInfoAvailable(id, headOnly, "<body><div id=\"contentWrapper\">" + resStr + "</div></body>");
                 }
                 catch
                 {
