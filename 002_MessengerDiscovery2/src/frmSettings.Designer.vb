@@ -15,7 +15,7 @@ Partial Class frmSettings
         Me.WLM_GENERAL = New System.Windows.Forms.TabPage()
         Me.TabPage4 = New System.Windows.Forms.TabPage()
         Me.Cat_IM = New System.Windows.Forms.TabPage()
-        Me.RightAlignContactMessages = New System.Windows.Forms.TabControl()
+        Me.IMTabControl = New System.Windows.Forms.TabControl()
         Me.TabPage5 = New System.Windows.Forms.TabPage()
         Me.TabPage6 = New System.Windows.Forms.TabPage()
         Me.TabPage1 = New System.Windows.Forms.TabPage()
@@ -193,7 +193,7 @@ Partial Class frmSettings
         Me.Cat_WLM.SuspendLayout()
         Me.TabControl2.SuspendLayout()
         Me.Cat_IM.SuspendLayout()
-        Me.RightAlignContactMessages.SuspendLayout()
+        Me.IMTabControl.SuspendLayout()
         Me.Cat_Alerts.SuspendLayout()
         Me.TabControl4.SuspendLayout()
         Me.Cat_Pinned.SuspendLayout()
@@ -328,18 +328,18 @@ Partial Class frmSettings
         Me.TabPage4.Name = "TabPage4"
         Me.TabPage4.Size = New System.Drawing.Size(437, 449)
         Me.TabPage4.Text = "Fixes"
-        Me.Cat_IM.Controls.Add(Me.RightAlignContactMessages)
+        Me.Cat_IM.Controls.Add(Me.IMTabControl)
         Me.Cat_IM.Location = New System.Drawing.Point(0, 0)
         Me.Cat_IM.Name = "Cat_IM"
         Me.Cat_IM.Size = New System.Drawing.Size(640, 625)
         Me.Cat_IM.Text = "Conversations"
-        Me.RightAlignContactMessages.Controls.Add(Me.TabPage5)
-        Me.RightAlignContactMessages.Controls.Add(Me.TabPage6)
-        Me.RightAlignContactMessages.Controls.Add(Me.TabPage1)
-        Me.RightAlignContactMessages.Location = New System.Drawing.Point(172, 84)
-        Me.RightAlignContactMessages.Name = "RightAlignContactMessages"
-        Me.RightAlignContactMessages.SelectedIndex = 0
-        Me.RightAlignContactMessages.Size = New System.Drawing.Size(445, 475)
+        Me.IMTabControl.Controls.Add(Me.TabPage5)
+        Me.IMTabControl.Controls.Add(Me.TabPage6)
+        Me.IMTabControl.Controls.Add(Me.TabPage1)
+        Me.IMTabControl.Location = New System.Drawing.Point(172, 84)
+        Me.IMTabControl.Name = "IMTabControl"
+        Me.IMTabControl.SelectedIndex = 0
+        Me.IMTabControl.Size = New System.Drawing.Size(445, 475)
         Me.TabPage5.Controls.Add(Me.TypingMessage)
         Me.TabPage5.Controls.Add(Me.NoRecordMessage)
         Me.TabPage5.Controls.Add(Me.RightAlignMessages)
@@ -1177,7 +1177,7 @@ Partial Class frmSettings
         Me.Cat_WLM.ResumeLayout(False)
         Me.TabControl2.ResumeLayout(False)
         Me.Cat_IM.ResumeLayout(False)
-        Me.RightAlignContactMessages.ResumeLayout(False)
+        Me.IMTabControl.ResumeLayout(False)
         Me.Cat_Alerts.ResumeLayout(False)
         Me.TabControl4.ResumeLayout(False)
         Me.Cat_Pinned.ResumeLayout(False)

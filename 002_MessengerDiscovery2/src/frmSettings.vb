@@ -43,11 +43,7 @@ Partial Public Class frmSettings
     Friend WithEvents TabControl2 As System.Windows.Forms.TabControl
     Friend WithEvents WLM_GENERAL As System.Windows.Forms.TabPage
     Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
-    ''' <summary>
-    ''' This field is a TabControl, not a check box, so it holds no setting value of its own despite
-    ''' its name.
-    ''' </summary>
-    Friend WithEvents RightAlignContactMessages As System.Windows.Forms.TabControl
+    Friend WithEvents IMTabControl As System.Windows.Forms.TabControl
     Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
     Friend WithEvents TabPage6 As System.Windows.Forms.TabPage
     Friend WithEvents TabControl4 As System.Windows.Forms.TabControl
