@@ -70,10 +70,9 @@ Public Class FacebookIMWindow
 
         Me.Icon = My.Resources.MainIcon
 
-        Dim strPath As String = MDMain.DataPath & "/Facebook/chattitle.png"
         ' Image.FromFile keeps the file locked while the image exists, and throws if the file is
         ' missing, which ends construction.
-        Me.BGImage = Image.FromFile(strPath)
+        Me.BGImage = Image.FromFile(MDMain.DataPath & "/Facebook/chattitle.png")
 
         Me.footerImage = CType(Image.FromFile(MDMain.DataPath & "/Facebook/chatfooter.png"), Bitmap)
 
@@ -641,7 +640,7 @@ Public Class FacebookIMWindow
         End Select
     End Function
 
-    Private Sub ResourceManage_GotResource(ByVal strUrl As String, ByVal ID As Long) Handles ResourceManager.GotResource
+    Private Sub ResourceManager_GotResource(ByVal strUrl As String, ByVal ID As Long) Handles ResourceManager.GotResource
         'Raised when a profile pic is complete.
 
         Select Case ID
@@ -787,7 +786,6 @@ Public Class FacebookIMWindow
             AppendText(Text, Color, New Font(Me.Font.Name, 10, FontStyle.Bold), 0, 2)
 
             History.InsertImage(FacebookChat.Properties.Resources.bullet)
-            Dim WLTNewLineLength As Long = History.TextLength
 
             Text = Message.MessageText & vbNewLine
             AppendText(Text, Color.Black, New Font(Me.Font.Name, 10, FontStyle.Regular), 0, 3)
@@ -867,22 +865,22 @@ Public Class FacebookIMWindow
             Me.History.InsertImage(FacebookChat.Properties.Resources.bullet)
             ' Taken after the bullet, so ParseBold and ParseUnderline only scan the text of this
             ' message.
-            Dim WLTNewLineLength As Integer = Me.History.TextLength
+            Dim MessageStart As Integer = Me.History.TextLength
 
             Dim SingleWords() As String
-            Dim Settings As Boolean = False
+            Dim ShowEmoticons As Boolean = False
 
             ' Emoticons are matched only as whole words split on single spaces. "hi :) there"
             ' gives three words, but ":)," keeps its comma and stays text. Two spaces in a row
             ' give an empty word, which appends nothing, so the spacing is kept.
-            SingleWords = Message.MessageText.Split(CChar(" "))
+            SingleWords = Message.MessageText.Split(" "c)
             If CurrentUser.Settings IsNot Nothing Then
-                Settings = CurrentUser.Settings.FacebookEmoticons And History.ShowsImages
+                ShowEmoticons = CurrentUser.Settings.FacebookEmoticons And History.ShowsImages
             End If
 
             Dim WordFont As New Font(Me.Font.Name, 10, FontStyle.Regular)
             For wordIndex As Integer = 0 To UBound(SingleWords)
-                If Settings And IsEmoticon(SingleWords(wordIndex)) Then
+                If ShowEmoticons And IsEmoticon(SingleWords(wordIndex)) Then
                     InsertEmoticon(History, SingleWords(wordIndex))
                 Else
                     Me.AppendText(SingleWords(wordIndex), Color.Black, WordFont, 0, 0)
@@ -893,8 +891,8 @@ Public Class FacebookIMWindow
 
             ' Runs after every word is appended, so a marker pair can span several words.
             ' Emoticons are already images by then.
-            ParseBold(History, WLTNewLineLength)
-            ParseUnderline(History, WLTNewLineLength)
+            ParseBold(History, MessageStart)
+            ParseUnderline(History, MessageStart)
 
             Me.AppendText(vbNewLine, Color.Black, New Font(Me.Font.Name, 10, FontStyle.Regular), 0, 3)
 

@@ -47,11 +47,11 @@ Public Class FacebookIMWindowManager
         Try
             ' Close raises FormClosed, whose handler removes the window from Windows, so the loop
             ' runs over a copy to avoid changing the list it enumerates.
-            Dim Windows2 As New List(Of FacebookIMWindow)(Windows)
-            For Each Window As FacebookIMWindow In Windows2
+            Dim WindowsCopy As New List(Of FacebookIMWindow)(Windows)
+            For Each Window As FacebookIMWindow In WindowsCopy
                 Window.Close()
             Next
-            Windows2.Clear()
+            WindowsCopy.Clear()
             Windows.Clear()
         Catch ex As Exception
         End Try

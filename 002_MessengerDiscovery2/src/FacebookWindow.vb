@@ -43,7 +43,7 @@ Public Class FacebookWindow
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         Select Case m.Msg
-            Case MD_MESSSAGE
+            Case MD_MESSAGE
                 Select Case m.WParam
                     Case New IntPtr(FBUI_UPDATEBGCOLOR)
                         ' Colour updates are ignored until a user is signed in.
@@ -82,7 +82,7 @@ Public Class FacebookWindow
     ''' Window message number and WParam sub-codes this window reacts to in WndProc. Any sender has
     ''' to use the same values.
     ''' </summary>
-    Private Const MD_MESSSAGE As Integer = 99011
+    Private Const MD_MESSAGE As Integer = 99011
     Private Const FBUI_UPDATEBGCOLOR As Integer = 1
     Private Const FBUI_HIDE As Integer = 2
     Private Const FBUI_UPDATEFRAME As Integer = 3
@@ -519,7 +519,7 @@ Public Class FacebookWindow
     End Sub
 
 
-    Private Sub MDLogo30_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MDButton.Click
+    Private Sub MDButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MDButton.Click
         Dim ControlRelativeToForm As Point = MDButton.PointToClient(Cursor.Position)
         MDMain.Instance.TrayMenuStrip.Show(MDButton.AsControl, ControlRelativeToForm)
     End Sub
@@ -611,14 +611,13 @@ Public Class FacebookWindow
     ''' back.
     ''' </summary>
     Public Function EnumOutput(ByVal hwnd As IntPtr, ByVal lParam As Integer) As Boolean
-        Dim i As Integer = 0
         ' GetWindowText copies at most Capacity - 1 characters, so longer titles are cut.
-        Dim classStr As New StringBuilder(255)
-        GetWindowText(hwnd, classStr, classStr.Capacity)
+        Dim windowText As New StringBuilder(255)
+        GetWindowText(hwnd, windowText, windowText.Capacity)
 
         ' Only windows whose title contains this string, other than this instance's main window,
         ' are asked whether they hold the same account.
-        If classStr.ToString().Contains("MessengerDiscovery 2.Net") Then
+        If windowText.ToString().Contains("MessengerDiscovery 2.Net") Then
             If hwnd <> MDMain.Instance.Handle Then
                 If MDMain.Instance.GetCurrentFacebook(hwnd, CurrentUser.Settings.FBEmail) Then AlreadySignedIn = True
             End If
@@ -748,7 +747,7 @@ SkipCheck:
     End Sub
 
 
-    Private Sub FBChat_ProfileUpdaed() Handles FBChat.ProfileUpdated
+    Private Sub FBChat_ProfileUpdated() Handles FBChat.ProfileUpdated
         If Not String.IsNullOrEmpty(FBChat.User.StatusUpdate) Then
             StatusUpdate.Visible = True
             StatusUpdate.Text = String.Format("{0} {1}", FBChat.User.StatusUpdate, FBChat.User.StatusUpdateOn)
@@ -784,7 +783,7 @@ SkipCheck:
                             MessageBox.Show(Language.ErrorMessage("FacebookMaintenance", "Your account is temporarily unavailable due to site maintenance." & vbNewLine & vbNewLine & "Please try again later."), "MessengerDiscovery", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         ElseIf Progress = FacebookChat.ELogInProgress.InvalidUsernamePass Then
                             If MessageBox.Show(Language.ErrorMessage("FacebookPasswordFailed", "Facebook sign in failed due to an incorrect email/password combination." & vbNewLine & vbNewLine & "Would you like to change your login details now?"), "MessengerDiscovery", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-                                MDMain.Instance.ShowSettings(6, 1)
+                                MDMain.Instance.ShowSettings(SettingsForms.Facebook_settings, 1)
                             End If
                         Else
                             MessageBox.Show(Language.ErrorMessage("FacebookUnknown", "Facebook could not sign in due to the following problem:") & " " & Errors.ErrorMessageExtended, "MessengerDiscovery", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -896,7 +895,7 @@ SkipCheck:
     End Sub
 
 
-    Private Sub ListView1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ContactListView.DoubleClick
+    Private Sub ContactListView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ContactListView.DoubleClick
         If ContactListView.SelectedItems.Count <> 1 Then Exit Sub
         If ContactListView.SelectedItems(0).Tag Is Nothing Then Exit Sub
 
@@ -908,8 +907,8 @@ SkipCheck:
         imWindow.BringToFront()
     End Sub
 
-    Private Sub MDOfflineLogo30_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MDOfflineButton.Click
-        MDLogo30_Click(Nothing, Nothing)
+    Private Sub MDOfflineButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MDOfflineButton.Click
+        MDButton_Click(Nothing, Nothing)
     End Sub
 
     Private Sub FBButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FBButton.Click

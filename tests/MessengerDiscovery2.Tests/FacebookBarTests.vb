@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports FacebookChat
 Imports FacebookChat.Messages
 
-''' <summary>The Facebook bar and chat windows (issue 9): a whole job against the web stand-in, and the list and chat window rules.</summary>
+''' <summary>The Facebook bar and chat windows: a whole job against the web stand-in, and the list and chat window rules.</summary>
 Public Class FacebookBarTests
     Private Shared Function [Call](ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
@@ -125,7 +125,7 @@ Public Class FacebookBarTests
             Dim w As FacebookIMWindow = Nothing
             OnUi(Sub()
                      list.Items(0).Selected = True
-                     [Call](m.FBWindow, "ListView1_DoubleClick", list, EventArgs.Empty)
+                     [Call](m.FBWindow, "ContactListView_DoubleClick", list, EventArgs.Empty)
                      w = m.FBWindow.IMWindows.Windows.Single()
                      w.Input.Text = "hello bob"
                      [Call](w, "Input_KeyDown", w.Input, New KeyEventArgs(Keys.Enter))
