@@ -343,7 +343,7 @@ Partial Public Class Alert
             ' Contact name and alert
             Dim font As Font
             Dim textBrush As SolidBrush
-            font = New Font(a.ContactFontName, CInt(a.ContactFontSize))
+            font = New Font(a.ContactFontName, a.ContactFontSize)
             textBrush = New SolidBrush(ColorTranslator.FromHtml(a.ContactFontColor))
             Dim strFormat As New StringFormat
             With strFormat
@@ -384,7 +384,7 @@ Partial Public Class Alert
             textBrush.Dispose()
 
             ' Event
-            font = New Font(a.EventFontName, CInt(a.EventFontSize))
+            font = New Font(a.EventFontName, a.EventFontSize)
             textBrush = New SolidBrush(ColorTranslator.FromHtml(a.EventFontColor))
             ' strFormat is shared with the contact name and disposed only after this.
             g.DrawString(strEvent, font, textBrush, a.EventFontPosition, strFormat)
@@ -411,14 +411,14 @@ Partial Public Class Alert
             Dim ToPoint As New Win32.Point(Me.Left, Me.Top)
 
             Dim Blend As Win32.BLENDFUNCTION
-            Blend.BlendOp = 0 ' AC_SRC_OVER
+            Blend.BlendOp = Win32.AC_SRC_OVER
             Blend.BlendFlags = 0
             ' A value of 255 adds no extra fading, so transparency comes only from the
             ' per-pixel alpha.
             Blend.SourceConstantAlpha = 255 'Bitmap = 255, PNG images = 0
-            Blend.AlphaFormat = 1 ' AC_SRC_ALPHA
+            Blend.AlphaFormat = Win32.AC_SRC_ALPHA
 
-            Win32.UpdateLayeredWindow(Me.Handle, ScreenDC, ToPoint, Sz, hDC, FromPoint, 0, Blend, 2) ' ULW_ALPHA
+            Win32.UpdateLayeredWindow(Me.Handle, ScreenDC, ToPoint, Sz, hDC, FromPoint, 0, Blend, Win32.ULW_ALPHA)
 
         Catch ex As Exception
             MsgBox("Exception on Alert.Redraw: " & ex.Message)

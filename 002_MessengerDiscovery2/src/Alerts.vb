@@ -12,7 +12,7 @@ Public Class Alerts
     Private AlertQueue As New ArrayList
     Private WLMAlerts As Boolean = True
     Private Delegate Sub DS_ShowAlert(ByVal Contact As Contact, ByVal strEvent As String)
-    Private Delegate Sub DS_ShowFacebookAlert(ByVal Contact As FacebookChat.FacebookContact, ByVal strMyMSNObj As String, ByVal SoundFile As String)
+    Private Delegate Sub DS_ShowFacebookAlert(ByVal Contact As FacebookChat.FacebookContact, ByVal strEvent As String, ByVal SoundFile As String)
     Public ReadOnly Property AlertSkinsPath() As String
         Get
             Return System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "/MessengerDiscovery 2/Alert Skins/"

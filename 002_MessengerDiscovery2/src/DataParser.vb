@@ -186,11 +186,11 @@ Public Class DataParser
           Dim c As Contact = ContactHandler.Find(Helpers.ParseEmail(strParams(5)), True)
           c.FriendlyNameEncoded = strParams(6)
           MDMain.Instance.CacheIP = strParams(2)
-          Dim num As Integer = 1863
+          Dim intPort As Integer = 1863
           ' CachePort must be read before CacheIP is cut down to the host part. A value with no
           ' ":" throws at the cut, and the line goes out unrewritten.
-          If (Integer.TryParse(MDMain.Instance.CacheIP.Substring(MDMain.Instance.CacheIP.IndexOf(":") + 1), num) = False) Then MsgBox("Port is non numeric!")
-          MDMain.Instance.CachePort = num
+          If (Integer.TryParse(MDMain.Instance.CacheIP.Substring(MDMain.Instance.CacheIP.IndexOf(":") + 1), intPort) = False) Then MsgBox("Port is non numeric!")
+          MDMain.Instance.CachePort = intPort
           MDMain.Instance.CacheIP = MDMain.Instance.CacheIP.Substring(0, MDMain.Instance.CacheIP.IndexOf(":"))
 
           ' The client is pointed at the local discovery port instead of the real server address
@@ -205,9 +205,9 @@ Public Class DataParser
           ' Only SB and NS redirects are rerouted. Other XFR lines pass unchanged.
           If strParams(2) = "SB" Or strParams(2) = "NS" Then
             MDMain.Instance.CacheIP = strParams(3)
-            Dim num As Integer = 1863
-            If (Integer.TryParse(MDMain.Instance.CacheIP.Substring(MDMain.Instance.CacheIP.IndexOf(":") + 1), num) = False) Then MsgBox("Port is non numeric!")
-            MDMain.Instance.CachePort = num
+            Dim intPort As Integer = 1863
+            If (Integer.TryParse(MDMain.Instance.CacheIP.Substring(MDMain.Instance.CacheIP.IndexOf(":") + 1), intPort) = False) Then MsgBox("Port is non numeric!")
+            MDMain.Instance.CachePort = intPort
             MDMain.Instance.CacheIP = MDMain.Instance.CacheIP.Substring(0, MDMain.Instance.CacheIP.IndexOf(":"))
             strData = Helpers.ReplaceParams(strParams, "127.0.0.1:" & MessengerDiscovery2Core.SharedValues.DiscoveryPort.ToString, 3)
           End If
@@ -234,8 +234,8 @@ Public Class DataParser
           Dim strParams() As String = Split(strData, " ")
           ' Only a ten-field CVR is inspected, and only when its last field contains "@".
           If UBound(strParams) = 9 Then
-            Dim sClientID As String = strParams(9)
-            If sClientID.Contains("@") AndAlso MDMain.Instance.FBWindow IsNot Nothing Then MDMain.Instance.FBWindow.UpdateColor(sClientID)
+            Dim sEmail As String = strParams(9)
+            If sEmail.Contains("@") AndAlso MDMain.Instance.FBWindow IsNot Nothing Then MDMain.Instance.FBWindow.UpdateColor(sEmail)
             Exit Select
           End If
 
@@ -272,11 +272,11 @@ Public Class DataParser
           End If
           '->
           If CurrentUser.Settings.ShowAsMobile AndAlso strData IsNot Nothing Then
-            Dim oldName As String
+            Dim sClientID As String
             If MDMain.Instance.MSNPVer = 18 Then
-              oldName = strParams(3)
-              If oldName.Contains(":") Then
-                Dim sterms As String() = oldName.Split(":")
+              sClientID = strParams(3)
+              If sClientID.Contains(":") Then
+                Dim sterms As String() = sClientID.Split(":")
                 Dim newid As Double = CDbl(sterms(0))
                 ' Setting the low bit of the client id: "48:0" becomes "49:0", and an odd id stays
                 ' as it is.
@@ -316,12 +316,12 @@ Public Class DataParser
           Dim msgThis As New NotifyCommand(Connection, strPayloadHeader, bPayloadBytes)
 
         Case "UBX"
-          Dim strEmail() As String = Split(strPayloadHeader, " ")
+          Dim strParams() As String = Split(strPayloadHeader, " ")
           Dim strData As String = System.Text.Encoding.UTF8.GetString(bPayloadBytes)
           If strData.Length = 0 Then
             Exit Sub
           End If
-          Dim from As Contact = ContactHandler.Find(Helpers.ParseEmail(strEmail(1)), True)
+          Dim from As Contact = ContactHandler.Find(Helpers.ParseEmail(strParams(1)), True)
           Try
             Dim msgXML As New XmlDocument
             ' With no resolver, no external resources are fetched while the UBX XML loads.

@@ -16,7 +16,7 @@ Partial Class MDMain
         Me.AccountSettingsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.Menu_EventLog = New System.Windows.Forms.ToolStripMenuItem()
         Me.MessengerDiscoveryTodayToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.HhhToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.HomeToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MessengerDiscoveryHomeToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MessenegrDiscoveryTodayToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MessengerDisToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -35,7 +35,7 @@ Partial Class MDMain
         '
         'TrayMenuStrip
         '
-        Me.TrayMenuStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ContactsToolStripMenuItem1, Me.ToolStripMenuItem1, Me.SettingsToolStripMenuItem2, Me.Menu_EventLog, Me.MessengerDiscoveryTodayToolStripMenuItem, Me.HhhToolStripMenuItem, Me.AboutToolStripMenuItem})
+        Me.TrayMenuStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ContactsToolStripMenuItem1, Me.ToolStripMenuItem1, Me.SettingsToolStripMenuItem2, Me.Menu_EventLog, Me.MessengerDiscoveryTodayToolStripMenuItem, Me.HomeToolStripMenuItem, Me.AboutToolStripMenuItem})
         Me.TrayMenuStrip.Name = "TrayMenuStrip"
         Me.ContactsToolStripMenuItem1.Text = "Contacts"
         Me.ToolStripMenuItem1.Text = "Webcam recorder"
@@ -46,8 +46,8 @@ Partial Class MDMain
         Me.AccountSettingsToolStripMenuItem.Text = "Account settings"
         Me.Menu_EventLog.Text = "Event log"
         Me.MessengerDiscoveryTodayToolStripMenuItem.Text = "MessengerDiscovery Today"
-        Me.HhhToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MessengerDiscoveryHomeToolStripMenuItem, Me.MessenegrDiscoveryTodayToolStripMenuItem, Me.MessengerDisToolStripMenuItem})
-        Me.HhhToolStripMenuItem.Text = "MessengerDiscovery Home"
+        Me.HomeToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MessengerDiscoveryHomeToolStripMenuItem, Me.MessenegrDiscoveryTodayToolStripMenuItem, Me.MessengerDisToolStripMenuItem})
+        Me.HomeToolStripMenuItem.Text = "MessengerDiscovery Home"
         Me.MessengerDiscoveryHomeToolStripMenuItem.Text = "Homepage"
         Me.MessenegrDiscoveryTodayToolStripMenuItem.Text = "Today"
         Me.MessengerDisToolStripMenuItem.Text = "Forums"
@@ -90,7 +90,7 @@ Partial Class MDMain
     Friend WithEvents AccountSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Menu_EventLog As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MessengerDiscoveryTodayToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents HhhToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HomeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MessengerDiscoveryHomeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MessenegrDiscoveryTodayToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MessengerDisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

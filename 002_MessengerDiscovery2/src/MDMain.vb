@@ -148,7 +148,7 @@ Public Class MDMain
         ShowMDToday()
     End Sub
 
-    Private Sub HomeToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles HhhToolStripMenuItem.Click, MessengerDiscoveryHomeToolStripMenuItem.Click
+    Private Sub HomeToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles HomeToolStripMenuItem.Click, MessengerDiscoveryHomeToolStripMenuItem.Click
         Helpers.OpenURL(ConfigurationManager.AppSettings("HomeUrl"))
     End Sub
 

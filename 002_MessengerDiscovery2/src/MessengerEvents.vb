@@ -473,8 +473,7 @@ Public Class MessengerEvents
             Dim d As New DS_Raise_ParseCommand(AddressOf Raise_ParseCommand)
             Return CBool(MDMain.Instance.Invoke(d, New Object() {strCommand, strParams, Connection}))
         End If
-        Dim Cmd As String = strCommand
-        Select Case Cmd
+        Select Case strCommand
             ' Each command matches either its English keyword or the localized keyword.
             Case "error", Language.Commands("Error", "error")
                 Connection.SendActionMessage("(M) " & strParams, True, True)

@@ -163,7 +163,7 @@ Class PluginHandler
     End Sub
 
     Private Shared Function LoadPlugIn(ByVal LoadPath As String) As IMDPlugin
-        Dim PforceMessageType As System.Type
+        Dim PluginInterface As System.Type
         Dim PlugIn As IMDPlugin = Nothing
 
         Try
@@ -173,8 +173,8 @@ Class PluginHandler
             For Each sendertype As Type In types
                 ' Types are matched by interface name, and if several match, the last one created
                 ' is returned. A load or cast failure returns what was found so far, or Nothing.
-                PforceMessageType = sendertype.GetInterface("MessengerDiscovery2.IMDPlugin")
-                If PforceMessageType IsNot Nothing Then
+                PluginInterface = sendertype.GetInterface("MessengerDiscovery2.IMDPlugin")
+                If PluginInterface IsNot Nothing Then
                     PlugIn = CType(ass.CreateInstance(sendertype.FullName), IMDPlugin)
                 End If
             Next

@@ -88,7 +88,7 @@ Public Class WLMAPI
             ' exist.
             If Not MDMain.Instance.FBWindow Is Nothing Then
                 If Not MDMain.Instance.FBWindow.IMWindows Is Nothing Then
-                    MDMain.Instance.FBWindow.IMWindows.OpenIMWindow(CType(o, FacebookChat.FacebookContact))
+                    MDMain.Instance.FBWindow.IMWindows.OpenIMWindow(fc)
                 End If
             End If
         End If
