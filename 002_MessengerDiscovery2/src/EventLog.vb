@@ -11,7 +11,7 @@ Public Class EventLog
             Exit Sub
         End If
         Dim strContact As String = Contact.Email
-        If CurrentUser.Settings.ShowContactBy = 1 AndAlso Not String.IsNullOrEmpty(Contact.DisplayFriendlyName) Then strContact = Contact.DisplayFriendlyName
+        If CurrentUser.Settings.ShowContactBy = MessengerDiscovery2Core.Settings.ShowContactByTypes.DisplayName AndAlso Not String.IsNullOrEmpty(Contact.DisplayFriendlyName) Then strContact = Contact.DisplayFriendlyName
         Dim item As New ListViewItem(Now.ToString("T"))
         item.SubItems.Add(strContact)
         item.SubItems.Add(strEvent)

@@ -184,7 +184,7 @@ Public Class Helpers
         ' Shows without taking focus, then raises above non-topmost windows at the form's current
         ' bounds. SWP_NOACTIVATE keeps that second step from activating it.
         ShowWindow(frm.Handle, SW_SHOWNOACTIVATE)
-        SetWindowPos(CType(frm.Handle.ToInt32(), IntPtr), (HWND_TOPMOST), frm.Left, frm.Top, frm.Width, frm.Height, SWP_NOACTIVATE)
+        SetWindowPos(frm.Handle, HWND_TOPMOST, frm.Left, frm.Top, frm.Width, frm.Height, SWP_NOACTIVATE)
     End Sub
 
     ''' <summary>

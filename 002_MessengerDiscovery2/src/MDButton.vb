@@ -76,7 +76,7 @@ Public Class MDButton
 
     Public Event Clicked(ByVal IntIndex As Integer)
 
-    Private Sub MDCategoryButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Parent.MouseDown
+    Private Sub Parent_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Parent.MouseDown
         ' MouseDownInMe marks that the press began here. Only then does MouseUp act, and MouseMove
         ' stops changing state.
         If MouseIsInMe(e) Then
@@ -212,9 +212,9 @@ Public Class MDButton
         ' The icon loads lazily on the first paint. A missing file clears _strIcon, so the file is
         ' not probed again and the text box falls back to the padded layout.
         If _strIcon IsNot Nothing AndAlso IconImage Is Nothing Then
-            Dim path2 As String = path & _strCategory & "/" & _strName & "_" & _strIcon & ".png"
-            If IO.File.Exists(path2) Then
-                IconImage = Image.FromFile(path2)
+            Dim iconPath As String = path & _strCategory & "/" & _strName & "_" & _strIcon & ".png"
+            If IO.File.Exists(iconPath) Then
+                IconImage = Image.FromFile(iconPath)
 
             Else
                 _strIcon = Nothing
@@ -272,7 +272,7 @@ Public Class MDButton
 
     End Sub
 
-    Private Sub MDCategoryButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Parent.Paint
+    Private Sub Parent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Parent.Paint
         If Not Visible Then Exit Sub
         PaintButton(e.Graphics)
     End Sub

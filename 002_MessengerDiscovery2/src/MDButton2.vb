@@ -40,7 +40,7 @@ Public Class MDButton2
         Image = Image.FromFile(szFilePath)
         ' The strip holds four equal frames side by side.
         _Width = CInt(Image.Width / 4)
-        _Height = CInt(Image.Height)
+        _Height = Image.Height
     End Sub
 
     Public Property Visible() As Boolean

@@ -190,8 +190,8 @@ Public Class PinnedContacts
                 Dim Found As Boolean = False
                 For Each Alert As Alert In _pinnedContactAlerts
                     If Alert.Contact.Email = strEmail Then
-                        Dim Contact2 As Contact = ContactHandler.Find(strEmail, True)
-                        If Contact2.Status = Contact.Statuses.Offline Then
+                        Dim PinnedContact As Contact = ContactHandler.Find(strEmail, True)
+                        If PinnedContact.Status = Contact.Statuses.Offline Then
                             If CurrentUser.Settings.OnlyPinOnline = True Then
                                 Alert.Visible = False
                             Else

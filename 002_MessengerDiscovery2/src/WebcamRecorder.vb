@@ -69,9 +69,9 @@ Public Class WebcamRecorder
         Email = _Email
         Me.Icon = My.Resources.MainIcon
         Dim rcClient As New Avi.RECT
-        Dim wdc2 As IntPtr
+        Dim wdc As IntPtr
         ' A single still of the client area is taken once, as the backdrop for choosing a region.
-        wdc2 = GetDC(hWnd)
+        wdc = GetDC(hWnd)
         GetClientRect(_hWnd, rcClient)
         pbPreview.Width = rcClient.right - rcClient.left
         ' The height is fixed at 400 whatever the client height is. Only the width follows the
@@ -83,8 +83,8 @@ Public Class WebcamRecorder
         ' Pins the button 6 px from the bottom-right corner.
         btnRecord.Left = Me.ClientSize.Width - btnRecord.Width - 6
         btnRecord.Top = Me.ClientSize.Height - btnRecord.Height - 6
-        BitBlt2(pbPreview, 0, 0, pbPreview.Width, pbPreview.Height, wdc2, 0, 0)
-        ReleaseDC(hWnd, wdc2)
+        BitBltToPictureBox(pbPreview, 0, 0, pbPreview.Width, pbPreview.Height, wdc, 0, 0)
+        ReleaseDC(hWnd, wdc)
         lblTitle.Text = Language.WebcamRecorder("Title", lblTitle.Text)
         Me.Text = lblTitle.Text
         lblSelect.Text = Language.WebcamRecorder("lblSelect", lblSelect.Text)
@@ -101,22 +101,22 @@ Public Class WebcamRecorder
         End If
     End Sub
 #Region "Get the image"
-    Private Sub BitBlt2(ByRef Destino As PictureBox, ByVal dX As Integer, ByVal dY As Integer, ByVal dW As Integer, ByVal dH As Integer, ByVal HDC1 As IntPtr, ByVal sX As Integer, ByVal sY As Integer)
+    Private Sub BitBltToPictureBox(ByRef Destino As PictureBox, ByVal dX As Integer, ByVal dY As Integer, ByVal dW As Integer, ByVal dH As Integer, ByVal HDC1 As IntPtr, ByVal sX As Integer, ByVal sY As Integer)
         Try
             Dim hdc As IntPtr
             Dim g As System.Drawing.Graphics = Destino.CreateGraphics
             Dim b As Bitmap = New Bitmap(dW, dH, g)
-            Dim temp2 As Graphics = System.Drawing.Graphics.FromImage(b)
-            hdc = temp2.GetHdc
+            Dim bitmapGraphics As Graphics = System.Drawing.Graphics.FromImage(b)
+            hdc = bitmapGraphics.GetHdc
             ' &HCC0020 is SRCCOPY, a plain copy of the source pixels.
             BitBlt(hdc, dX, dY, dW, dH, HDC1, sX, sY, &HCC0020)
             If Destino.Image IsNot Nothing Then Destino.Image.Dispose()
             ' A clone is shown so the working bitmap can be disposed. The previous preview image
             ' is disposed first.
             Destino.Image = b.Clone
-            temp2.ReleaseHdc(hdc)
+            bitmapGraphics.ReleaseHdc(hdc)
             g.Dispose()
-            temp2.Dispose()
+            bitmapGraphics.Dispose()
             b.Dispose()
         Catch ex As Exception
             ' This runs in the constructor, before the form has a handle, so the failure is
@@ -201,7 +201,7 @@ Public Class WebcamRecorder
         End If
 
     End Sub
-    Private Sub WebcamRecorder_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pbPreview.Paint
+    Private Sub pbPreview_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pbPreview.Paint
         With e.Graphics
             .DrawRectangle(New Pen(Color.Black, 1), New Rectangle(SelectArea.X, SelectArea.Y, SelectArea.Width, SelectArea.Height))
         End With
@@ -328,8 +328,7 @@ Public Class WebcamRecorder
         BeginRecording()
     End Sub
     Public Function IsEven(ByVal Number As Long) As Boolean
-        Dim bl As Boolean = (Number Mod 2 = 0)
-        Return bl
+        Return (Number Mod 2 = 0)
     End Function
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         StopRecording()

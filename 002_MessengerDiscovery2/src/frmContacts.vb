@@ -28,8 +28,8 @@ Public Class frmContacts
 
             Me.BackColor = RegistrySettings.GetWLMColour(MDMain.Instance)
 
-            Dim strImageLeft As String = MDMain.DataPath & "/Contacts/Background.png"
-            Dim Image As Image = Image.FromFile(strImageLeft)
+            Dim strBackgroundPath As String = MDMain.DataPath & "/Contacts/Background.png"
+            Dim Image As Image = Image.FromFile(strBackgroundPath)
             Me.BackgroundImage = Image
             Me.BackgroundImageLayout = ImageLayout.None
             ' The form takes its size from the background image, so the button positions below

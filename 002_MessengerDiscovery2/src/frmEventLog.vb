@@ -104,12 +104,12 @@ Public Class frmEventLog
 
         End Try
     End Sub
-    Dim blOR As Boolean = False
+    Dim blInResize As Boolean = False
     Dim blOR2 As Boolean = False
     Private Sub frmEventLog_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' Guards against re-entry while this handler runs.
-        If blOR Then Exit Sub
-        blOR = True
+        If blInResize Then Exit Sub
+        blInResize = True
         ' Both lists fill the area above the search box docked at the bottom.
         Me.lstEvents.Height = Me.ClientSize.Height - Me.SearchBox.Height
         Me.lstEvents.Width = Me.ClientSize.Width
@@ -119,7 +119,7 @@ Public Class frmEventLog
 
         Me.RefreshColumns()
         Me.RefreshSearchColumns()
-        blOR = False
+        blInResize = False
     End Sub
     Private m_SortingColumn As ColumnHeader
 
@@ -177,13 +177,13 @@ Public Class frmEventLog
     Private Sub SearchBox_SearchChanged() Handles SearchBox.SearchChanged
         ' The list is rebuilt inside Begin/EndUpdate to avoid redrawing per row.
         Me.lstResults.BeginUpdate()
-        Dim lg As Long = 0
+        Dim lMatches As Long = 0
         Me.lstResults.Items.Clear()
         For iTmp As Integer = 0 To Me.lstEvents.Items.Count - 1
-            Dim strC As String = Me.lstEvents.Items(iTmp).SubItems(1).Text
+            Dim strContact As String = Me.lstEvents.Items(iTmp).SubItems(1).Text
             ' Matches the Contact column case-insensitively anywhere in the text; a blank search
             ' matches every event.
-            If strC.IndexOf(Me.SearchBox.SearchText.Trim, System.StringComparison.InvariantCultureIgnoreCase) > -1 Then
+            If strContact.IndexOf(Me.SearchBox.SearchText.Trim, System.StringComparison.InvariantCultureIgnoreCase) > -1 Then
                 Dim objLine As New ListViewItem
                 With objLine
                     .Text = Me.lstEvents.Items(iTmp).Text
@@ -192,13 +192,13 @@ Public Class frmEventLog
                     .SubItems.Add(Me.lstEvents.Items(iTmp).SubItems(1).Text)
                     .SubItems.Add(Me.lstEvents.Items(iTmp).SubItems(2).Text)
                 End With
-                lg += 1
+                lMatches += 1
                 Me.lstResults.Items.Add(objLine)
             End If
         Next
         ' With no match, a blank row and a row with the message in the Contact column are shown,
         ' so lstResults is never empty.
-        If lg = 0 Then
+        If lMatches = 0 Then
             Dim objLine As New ListViewItem
             With objLine
                 .Text = Nothing

@@ -58,10 +58,10 @@ Public Class frmURLCheck
 
                     Helpers.OpenURL(strURL)
                 Else
-                    Dim HAHA As New frmURLCheckPositive(mMain)
-                    HAHA.strURL = strURL
-                    HAHA.strURLMI = strURLMI
-                    HAHA.ShowForm()
+                    Dim frmPositive As New frmURLCheckPositive(mMain)
+                    frmPositive.strURL = strURL
+                    frmPositive.strURLMI = strURLMI
+                    frmPositive.ShowForm()
 
                     Me.Close()
                 End If

@@ -56,7 +56,7 @@ Public Class frmURLCheckPositive
     ''' <summary>
     ''' Opens the original URL despite the warning.
     ''' </summary>
-    Private Sub Label4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblVisitAnyway.Click
+    Private Sub lblVisitAnyway_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblVisitAnyway.Click
         Helpers.OpenURL(strURL)
         Me.Close()
     End Sub

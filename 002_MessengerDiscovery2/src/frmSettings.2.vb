@@ -1,4 +1,0 @@
-Partial Public Class frmSettings
-    Inherits System.Windows.Forms.Form
-
-End Class
