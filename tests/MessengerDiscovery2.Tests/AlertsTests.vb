@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 
-''' <summary>Alerts and pinned contacts (issue 5), drawn from the Default skin, on the UI thread.</summary>
+''' <summary>Alerts and pinned contacts, drawn from the Default skin, on the UI thread.</summary>
 Public Class AlertsTests
     ''' <summary>The open alerts, after closing those other tests left; the skin is copied where the program reads it.</summary>
     Private Shared Function Queue() As ArrayList

@@ -2,7 +2,7 @@ Imports System.Linq
 Imports System.Reflection
 Imports System.Windows.Forms
 
-''' <summary>The event log window and the contacts window (issue 6), on the UI thread.</summary>
+''' <summary>The event log window and the contacts window, on the UI thread.</summary>
 Public Class ContactsEventLogTests
     Private Shared Function Texts(ByVal list As ListView, ByVal column As Integer) As String()
         Return list.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(column).Text).ToArray()

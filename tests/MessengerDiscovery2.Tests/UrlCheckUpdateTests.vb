@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Threading
 Imports System.Windows.Forms
 
-''' <summary>The URL check, the update check and the Today window (issue 10).</summary>
+''' <summary>The URL check, the update check and the Today window.</summary>
 Public Class UrlCheckUpdateTests
     Private Shared http As HttpListener, Posted As String
 

@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports System.Drawing
 Imports System.Threading
 
-''' <summary>The webcam recorder (issue 10): a recording by a signed-in user, and the region it records.</summary>
+''' <summary>The webcam recorder: a recording by a signed-in user, and the region it records.</summary>
 Public Class WebcamTests
     Private Shared Function Recorder(ByVal email As String) As WebcamRecorder
         Return New WebcamRecorder(MessengerDiscovery2Core.MessengerWindows.ContactListWindowHandle.ToInt64, email)
