@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports FacebookChat
 Imports FacebookChat.Messages
 
-''' <summary>The Facebook bar and chat windows: a whole job against the web stand-in, and the list and chat window rules.</summary>
+''' <summary>The Facebook bar and chat windows: a whole chat against the web stand-in, and the list and chat window rules.</summary>
 Public Class FacebookBarTests
     Private Shared Function [Call](ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)

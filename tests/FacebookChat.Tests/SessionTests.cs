@@ -4,12 +4,12 @@ using Xunit;
 namespace FacebookChat.Tests
 {
     [Collection("StandIn")]
-    public class JobTests
+    public class SessionTests
     {
         readonly StandIn s;
         readonly Peer alice, bob;
 
-        public JobTests(StandIn standIn)
+        public SessionTests(StandIn standIn)
         {
             s = standIn;
             alice = s.Alice;
