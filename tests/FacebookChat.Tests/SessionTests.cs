@@ -39,8 +39,10 @@ namespace FacebookChat.Tests
             Assert.True(alice.Wait("typing Bob Jones True"));
             bob.Do("send 100001 hi alice");
             Assert.True(alice.Wait("received Bob Jones hi alice"));
+            // Other tests' messages print "sending" too: this one is the next such line.
+            int sending = Regex.Matches(alice.ToString(), "(?m)^sending ").Count;
             alice.Do("send 100002 hello bob");
-            Assert.True(alice.Wait("^sending "));
+            Assert.True(alice.Wait("^sending ", sending + 1));
             Assert.True(alice.Wait("sent Bob Jones hello bob " + alice.Line("^sending ").Substring(8)));
             Assert.True(bob.Wait("received Alice Smith hello bob"));
         }
