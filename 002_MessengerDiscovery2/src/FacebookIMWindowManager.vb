@@ -30,11 +30,12 @@ Public Class FacebookIMWindowManager
     Public Function OpenIMWindow(ByVal oContact As FacebookChat.FacebookContact) As FacebookIMWindow
         ' Find creates the window when none is open, so this shows either an existing or a new
         ' one; when creating it fails, nothing is shown.
-        If mMain.FBWindow.IMWindows.Find(oContact) Is Nothing Then Return Nothing
-        If mMain.FBWindow.IMWindows.Find(oContact).WindowState = FormWindowState.Minimized Then mMain.FBWindow.IMWindows.Find(oContact).WindowState = FormWindowState.Normal
-        mMain.FBWindow.IMWindows.Find(oContact).Show()
-        mMain.FBWindow.IMWindows.Find(oContact).BringToFront()
-        Return mMain.FBWindow.IMWindows.Find(oContact)
+        Dim IMWindow As FacebookIMWindow = mMain.FBWindow.IMWindows.Find(oContact)
+        If IMWindow Is Nothing Then Return Nothing
+        If IMWindow.WindowState = FormWindowState.Minimized Then IMWindow.WindowState = FormWindowState.Normal
+        IMWindow.Show()
+        IMWindow.BringToFront()
+        Return IMWindow
     End Function
 
     Public Sub UpdateContactStatus(ByVal Contact As FacebookChat.FacebookContact)
