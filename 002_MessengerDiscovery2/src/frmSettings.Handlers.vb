@@ -530,23 +530,8 @@ Public Class RegistrySettings
     GetWLMColour = System.Drawing.ColorTranslator.FromHtml("#" & hexColour.Substring(4, 2) & hexColour.Substring(2, 2) & hexColour.Substring(0, 2))
   End Function
     Public Shared Function GetWLMColourIgnore(ByVal email As String) As System.Drawing.Color
-        Dim Colour As Long = &HFFDEB13A, MyKey As Microsoft.Win32.RegistryKey
-        Dim WLMColour As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml("#3AB1DE") 'MD default color
-        If email Is Nothing Then Return WLMColour
-        MyKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\MSNMessenger\PerPassportSettings\" & Helpers.getUserId(email), True)
-        If MyKey Is Nothing Then Return WLMColour
-
-        If Not (MyKey.GetValue("MainWndLastColor") Is Nothing) Then _
-                Colour = CLng(MyKey.GetValue("MainWndLastColor"))
-
-        MyKey.Close()
-
-        If Colour < 0 Then Colour += 16777216
-        Dim hexColour As String = Convert.ToString(Colour, 16)
-        While hexColour.Length < 6 : hexColour = "0" & hexColour : End While
-        If hexColour = "fffffe" Or hexColour = "fffffd" Then hexColour = "DEB13A"
-        WLMColour = System.Drawing.ColorTranslator.FromHtml("#" & hexColour.Substring(4, 2) & hexColour.Substring(2, 2) & hexColour.Substring(0, 2))
-        Return WLMColour
+        ' The same colour, with the same default, as GetWLMColour.
+        Return GetWLMColour(email)
     End Function
 
   Public Shared Function GetWLMColour(ByVal oMain As MDMain) As System.Drawing.Color
